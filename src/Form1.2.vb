@@ -5,7 +5,7 @@ Partial Public Class Form1
     ''' Rebuilds window_status.txt in shift_jis from the window position and every viewer setting.
     ''' If neither the current nor the previously saved position is usable, nothing is written.
     ''' </summary>
-    Private Sub F_window_location_write()
+    Friend Sub F_window_location_write()
         ' Nothing is saved unless start_ok is 1.
         If start_ok = 1 Then
             Dim err_flg As Integer = 0

@@ -3,7 +3,7 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     ''    設定ファイルによるウィンドウ設定。
-    Private Sub F_window_location_set()
+    Friend Sub F_window_location_set()
         ' The position is only collected during the loop and applied after it, so the window moves
         ' only after every other setting, including the title bar, has been handled.
         Dim location As String = ""

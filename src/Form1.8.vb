@@ -161,7 +161,7 @@ Partial Public Class Form1
                             Try
                                 ' The file is always written in JPEG format, whatever the
                                 ' extension of filename.
-                                _PictureBox(Num).Image.Save(savefolder & "\" & filename, Imaging.ImageFormat.Jpeg)
+                                _PictureBox(Num).Image.Save(IO.Path.Combine(savefolder, filename), Imaging.ImageFormat.Jpeg)
                                 show_warning(savefolder & "\" & filename & "を保存しました")
                                 log1write(savefolder & "\" & filename & "を保存しました")
                             Catch ex As Exception
@@ -699,9 +699,9 @@ Partial Public Class Form1
                     Case 8
                         '全てのウィンドウで全画面表示切替
                         If form3_start_ok = 1 Then
-                            ' The viewer's own handler does the toggle with code 7.
+                            ' The viewer's own full-screen toggle is its code 6.
                             If Form3.Visible = True Then
-                                Form3.MouceClickedSelect(7)
+                                Form3.MouceClickedSelect(6)
                             End If
                         End If
 

@@ -203,9 +203,9 @@ Partial Public Class Form1
             Dim spath As String = System.Reflection.Assembly.GetExecutingAssembly.Location
             If spath.Length > 0 Then
                 ' Builds an "html" folder next to the executable, for example "C:\app\x.exe" gives
-                ' "C:\app\html". Without a backslash it falls back to "\html", which the Trim
-                ' below turns into a relative "html".
-                Dim p1 As Integer = spath.LastIndexOf("\")
+                ' "C:\app\html" and "/app/x.exe" gives "/app/html". Without a separator it falls
+                ' back to "\html", which the Trim below turns into a relative "html".
+                Dim p1 As Integer = spath.LastIndexOf(IO.Path.DirectorySeparatorChar)
                 If p1 >= 0 Then
                     S_wwwroot = spath.Substring(0, p1 + 1) & "html"
                 Else

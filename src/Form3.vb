@@ -471,7 +471,7 @@ Public Class Form3
                 If filename.IndexOf("?") > 0 And filename.IndexOf("format=jpg") > 0 Then filename = filename.Substring(0, filename.IndexOf("?")) & ".jpg"
 
                 ' Always encoded as JPEG, whatever the file name says.
-                PictureBox1.Image.Save(save_path & "\" & filename, System.Drawing.Imaging.ImageFormat.Jpeg)
+                PictureBox1.Image.Save(IO.Path.Combine(save_path, filename), System.Drawing.Imaging.ImageFormat.Jpeg)
                 labelWarning_timer = labelWarningDuration
                 LabelWarning.Text = save_path & "\" & filename & "を保存しました"
                 log1write(save_path & "\" & filename & "を保存しました")

@@ -284,4 +284,39 @@ Module M_共通変数
     End Structure
     Public NGID() As ngidstructure
 
+    '消去した画像のURL(NGリスト)
+    Public Structure ngurlstructure
+        Public url As String
+        Public past As Integer '1=表示時間経過で消去されたもの
+        Public Overloads Overrides Function Equals(ByVal obj As Object) As Boolean
+            ' The argument is a link string, so Array.IndexOf finds an entry by its URL. Nothing
+            ' or "" never matches.
+            Dim link As String = obj 'オブジェクトを型変換する。
+            If link = "" Then
+                Return False
+            End If
+            If Me.url = link Then
+                Return True
+            Else
+                Return False
+            End If
+        End Function
+    End Structure
+    Public NG_urls() As ngurlstructure
+    Public NG_urls_limit As Integer = 1000
+
+    'モザイク
+    Public Mosaic_URLs_ON As Integer = 0
+    Public Mosaic_URLs() As String
+    Public Mosaic_URLs_str As String = ""
+    Public Mosaic_divide As Integer = 32
+    Public Mosaic_white_URLs() As String
+
+    '動画を開くアプリ
+    Public Structure browser4moviestructure
+        Public sites As String
+        Public exePath As String
+    End Structure
+    Public Browser4movie() As browser4moviestructure
+
 End Module

@@ -250,7 +250,7 @@ Partial Public Class Form1
             Try
                 ' Image.FromFile keeps the file locked while the Image lives. Any failure to load
                 ' falls back to the built-in resource.
-                image_error_jpg = Image.FromFile("html\video_error.jpg")
+                image_error_jpg = Image.FromFile(IO.Path.Combine("html", "video_error.jpg"))
             Catch ex As Exception
                 image_error_jpg = My.Resources.video_error
             End Try
@@ -262,7 +262,7 @@ Partial Public Class Form1
         '--------------------------------
         If file_exist("html\image_youtube.jpg") = 1 Then
             Try
-                image_youtube_jpg = Image.FromFile("html\image_youtube.jpg")
+                image_youtube_jpg = Image.FromFile(IO.Path.Combine("html", "image_youtube.jpg"))
             Catch ex As Exception
                 image_youtube_jpg = My.Resources.video_youtube
             End Try
@@ -275,7 +275,7 @@ Partial Public Class Form1
         '--------------------------------
         If file_exist("html\image_nico.jpg") = 1 Then
             Try
-                image_nico_jpg = Image.FromFile("html\image_nico.jpg")
+                image_nico_jpg = Image.FromFile(IO.Path.Combine("html", "image_nico.jpg"))
             Catch ex As Exception
                 image_nico_jpg = My.Resources.video_nico
             End Try
@@ -288,7 +288,7 @@ Partial Public Class Form1
         '--------------------------------
         If file_exist("html\image_imgur.jpg") = 1 Then
             Try
-                image_imgur_jpg = Image.FromFile("html\image_imgur.jpg")
+                image_imgur_jpg = Image.FromFile(IO.Path.Combine("html", "image_imgur.jpg"))
             Catch ex As Exception
                 image_imgur_jpg = My.Resources.video_imgur
             End Try
@@ -301,7 +301,7 @@ Partial Public Class Form1
         '--------------------------------
         If file_exist("html\image_tweet.jpg") = 1 Then
             Try
-                image_tweet_jpg = Image.FromFile("html\image_tweet.jpg")
+                image_tweet_jpg = Image.FromFile(IO.Path.Combine("html", "image_tweet.jpg"))
             Catch ex As Exception
                 image_tweet_jpg = My.Resources.video_tweet
             End Try
@@ -314,7 +314,7 @@ Partial Public Class Form1
         '--------------------------------
         If file_exist("html\image_other.jpg") = 1 Then
             Try
-                image_other_jpg = Image.FromFile("html\image_other.jpg")
+                image_other_jpg = Image.FromFile(IO.Path.Combine("html", "image_other.jpg"))
             Catch ex As Exception
                 image_other_jpg = My.Resources.video_other
             End Try
@@ -331,7 +331,7 @@ Partial Public Class Form1
             ' after the image_* block. A favicon and its large image may then be one shared
             ' object, and disposing either one disposes both.
             Try
-                favi_youtube_jpg = Image.FromFile("html\favi_youtube.jpg")
+                favi_youtube_jpg = Image.FromFile(IO.Path.Combine("html", "favi_youtube.jpg"))
             Catch ex As Exception
                 favi_youtube_jpg = image_youtube_jpg
             End Try
@@ -344,7 +344,7 @@ Partial Public Class Form1
         '--------------------------------
         If file_exist("html\favi_nico.jpg") = 1 Then
             Try
-                favi_nico_jpg = Image.FromFile("html\favi_nico.jpg")
+                favi_nico_jpg = Image.FromFile(IO.Path.Combine("html", "favi_nico.jpg"))
             Catch ex As Exception
                 favi_nico_jpg = image_nico_jpg
             End Try
@@ -357,7 +357,7 @@ Partial Public Class Form1
         '--------------------------------
         If file_exist("html\favi_imgur.jpg") = 1 Then
             Try
-                favi_imgur_jpg = Image.FromFile("html\favi_imgur.jpg")
+                favi_imgur_jpg = Image.FromFile(IO.Path.Combine("html", "favi_imgur.jpg"))
             Catch ex As Exception
                 favi_imgur_jpg = image_imgur_jpg
             End Try
@@ -370,7 +370,7 @@ Partial Public Class Form1
         '--------------------------------
         If file_exist("html\favi_tweet.jpg") = 1 Then
             Try
-                favi_tweet_jpg = Image.FromFile("html\favi_tweet.jpg")
+                favi_tweet_jpg = Image.FromFile(IO.Path.Combine("html", "favi_tweet.jpg"))
             Catch ex As Exception
                 favi_tweet_jpg = image_tweet_jpg
             End Try
@@ -383,7 +383,7 @@ Partial Public Class Form1
         '--------------------------------
         If file_exist("html\favi_other.jpg") = 1 Then
             Try
-                favi_other_jpg = Image.FromFile("html\favi_other.jpg")
+                favi_other_jpg = Image.FromFile(IO.Path.Combine("html", "favi_other.jpg"))
             Catch ex As Exception
                 favi_other_jpg = image_other_jpg
             End Try
