@@ -382,7 +382,7 @@ exit_b_null:
         Dim sourceBitmap As System.Drawing.Bitmap = CType(sourceImage.Clone, System.Drawing.Bitmap)
 
         'ソースイメージのデータをロックする
-        Dim sourceData As System.Drawing.Imaging.BitmapData = sourceBitmap.LockBits(New Rectangle(0, 0, sourceBitmap.Width, sourceBitmap.Height), System.Drawing.Imaging.ImageLockMode.[ReadOnly], sourceBitmap.PixelFormat)
+        Dim sourceData As System.Drawing.Imaging.BitmapData = sourceBitmap.LockBits(New Rectangle(0, 0, sourceBitmap.Width, sourceBitmap.Height), System.Drawing.Imaging.ImageLockMode.ReadWrite, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
 
         'ソースデータをコピーするための配列
         Dim pixel_size As Integer

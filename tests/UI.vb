@@ -36,6 +36,7 @@ Public Module UI
             Throw New TimeoutException("UI thread did not finish the test")
         End If
         If err IsNot Nothing Then
+            IO.File.WriteAllText(IO.Path.Combine(Bin, "failed-test.log"), Global.ImageInClip.M_ログ.log1)
             err.Throw()
         End If
     End Sub
@@ -62,6 +63,8 @@ Public Module UI
         If IO.Directory.Exists(Html) Then
             IO.Directory.Delete(Html, True)
         End If
+        Start_proxy()
+        Start_tvtcomment()
         Global.ImageInClip.My.MyProject.Forms.Form1.Show()
         Pump(500)
     End Sub
