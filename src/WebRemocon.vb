@@ -479,9 +479,9 @@ close_response:
             Dim t As Date = Now
             Dim ut As Integer = time2unix(t)
             Dim tempfilename As String = "tmp_" & ut.ToString & t.Millisecond.ToString("D3") & "_" & bytes(bytes.Length - 1).ToString & bytes(bytes.Length - 2).ToString & ".mp4"
-            Dim tspath As String = _wwwroot.TrimEnd("\") & "\" & tempfilename
+            Dim tspath As String = IO.Path.Combine(_wwwroot, tempfilename)
             If BB_thumbnail_folder.Length > 0 Then
-                tspath = BB_thumbnail_folder.TrimEnd("\") & "\" & tempfilename
+                tspath = IO.Path.Combine(BB_thumbnail_folder, tempfilename)
             End If
 
             If file_exist(BB_thumbnail_ffmpeg_path) = 1 Then

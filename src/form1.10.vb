@@ -246,7 +246,7 @@ Partial Public Class Form1
         '--------------------------------
         'リンク切れ
         '--------------------------------
-        If file_exist("html\video_error.jpg") = 1 Then
+        If file_exist(IO.Path.Combine("html", "video_error.jpg")) = 1 Then
             Try
                 ' Image.FromFile keeps the file locked while the Image lives. Any failure to load
                 ' falls back to the built-in resource.
@@ -260,7 +260,7 @@ Partial Public Class Form1
         '--------------------------------
         'youtube
         '--------------------------------
-        If file_exist("html\image_youtube.jpg") = 1 Then
+        If file_exist(IO.Path.Combine("html", "image_youtube.jpg")) = 1 Then
             Try
                 image_youtube_jpg = Image.FromFile(IO.Path.Combine("html", "image_youtube.jpg"))
             Catch ex As Exception
@@ -273,7 +273,7 @@ Partial Public Class Form1
         '--------------------------------
         'nnico
         '--------------------------------
-        If file_exist("html\image_nico.jpg") = 1 Then
+        If file_exist(IO.Path.Combine("html", "image_nico.jpg")) = 1 Then
             Try
                 image_nico_jpg = Image.FromFile(IO.Path.Combine("html", "image_nico.jpg"))
             Catch ex As Exception
@@ -286,7 +286,7 @@ Partial Public Class Form1
         '--------------------------------
         'imgur
         '--------------------------------
-        If file_exist("html\image_imgur.jpg") = 1 Then
+        If file_exist(IO.Path.Combine("html", "image_imgur.jpg")) = 1 Then
             Try
                 image_imgur_jpg = Image.FromFile(IO.Path.Combine("html", "image_imgur.jpg"))
             Catch ex As Exception
@@ -299,7 +299,7 @@ Partial Public Class Form1
         '--------------------------------
         'img twi
         '--------------------------------
-        If file_exist("html\image_tweet.jpg") = 1 Then
+        If file_exist(IO.Path.Combine("html", "image_tweet.jpg")) = 1 Then
             Try
                 image_tweet_jpg = Image.FromFile(IO.Path.Combine("html", "image_tweet.jpg"))
             Catch ex As Exception
@@ -312,7 +312,7 @@ Partial Public Class Form1
         '--------------------------------
         'other
         '--------------------------------
-        If file_exist("html\image_other.jpg") = 1 Then
+        If file_exist(IO.Path.Combine("html", "image_other.jpg")) = 1 Then
             Try
                 image_other_jpg = Image.FromFile(IO.Path.Combine("html", "image_other.jpg"))
             Catch ex As Exception
@@ -326,7 +326,7 @@ Partial Public Class Form1
         '--------------------------------
         'youtube
         '--------------------------------
-        If file_exist("html\favi_youtube.jpg") = 1 Then
+        If file_exist(IO.Path.Combine("html", "favi_youtube.jpg")) = 1 Then
             ' The favicon fallbacks reuse the Image objects loaded above, so this block must run
             ' after the image_* block. A favicon and its large image may then be one shared
             ' object, and disposing either one disposes both.
@@ -342,7 +342,7 @@ Partial Public Class Form1
         '--------------------------------
         'nnico
         '--------------------------------
-        If file_exist("html\favi_nico.jpg") = 1 Then
+        If file_exist(IO.Path.Combine("html", "favi_nico.jpg")) = 1 Then
             Try
                 favi_nico_jpg = Image.FromFile(IO.Path.Combine("html", "favi_nico.jpg"))
             Catch ex As Exception
@@ -355,7 +355,7 @@ Partial Public Class Form1
         '--------------------------------
         'imgur
         '--------------------------------
-        If file_exist("html\favi_imgur.jpg") = 1 Then
+        If file_exist(IO.Path.Combine("html", "favi_imgur.jpg")) = 1 Then
             Try
                 favi_imgur_jpg = Image.FromFile(IO.Path.Combine("html", "favi_imgur.jpg"))
             Catch ex As Exception
@@ -368,7 +368,7 @@ Partial Public Class Form1
         '--------------------------------
         'tweet
         '--------------------------------
-        If file_exist("html\favi_tweet.jpg") = 1 Then
+        If file_exist(IO.Path.Combine("html", "favi_tweet.jpg")) = 1 Then
             Try
                 favi_tweet_jpg = Image.FromFile(IO.Path.Combine("html", "favi_tweet.jpg"))
             Catch ex As Exception
@@ -381,7 +381,7 @@ Partial Public Class Form1
         '--------------------------------
         'other
         '--------------------------------
-        If file_exist("html\favi_other.jpg") = 1 Then
+        If file_exist(IO.Path.Combine("html", "favi_other.jpg")) = 1 Then
             Try
                 favi_other_jpg = Image.FromFile(IO.Path.Combine("html", "favi_other.jpg"))
             Catch ex As Exception
