@@ -15,6 +15,7 @@ fi
 if [ -z "$DISPLAY" ]; then
   Xvfb :99 -screen 0 1280x1024x24 & export DISPLAY=:99
   sleep 1
+  openbox &
 fi
 export MONO_IOMAP=all ComSpec="$PWD/stubs/cmd"
 trap 'kill $(jobs -p) 2>/dev/null' EXIT

@@ -174,6 +174,7 @@ Public Class ServiceTests
         UI.Run(Sub()
                    Dim recorder As String = IO.Path.Combine(Bin, "movie_browser.sh")
                    Dim recorded As String = IO.Path.Combine(Bin, "movie_browser.txt")
+                   IO.File.Delete(recorded)
                    IO.File.WriteAllText(recorder, "#!/bin/sh" & vbLf & "echo ""$1"" > '" & recorded & "'" & vbLf)
                    Process.Start("chmod", "+x " & recorder).WaitForExit()
                    Browser4movie = {New browser4moviestructure With {.sites = "movies.example|clips.example", .exePath = recorder}}

@@ -1,13 +1,15 @@
 #!/bin/bash
-# Builds the program, its stand-ins and the tests, then runs the tests under Mono (Xvfb when there
-# is no DISPLAY). Ends with "N passed, N failed".
+# Builds the program, its stand-ins and the tests, then runs the tests under Mono (Xvfb and the
+# openbox window manager, which maximises windows, when there is no DISPLAY). Ends with "N passed, N failed".
 set -eo pipefail
 cd "$(dirname "$0")/.."
 dotnet build tests/ImageInClip.Tests.vbproj -nologo -v q
 if [ -z "$DISPLAY" ]; then
   Xvfb :98 -screen 0 1280x1024x24 & xvfb=$!
-  trap 'kill $xvfb' EXIT
   export DISPLAY=:98
+  sleep 1
+  openbox & wm=$!
+  trap 'kill $wm $xvfb' EXIT
   sleep 1
 fi
 export MONO_IOMAP=all ComSpec="$PWD/stubs/cmd"
