@@ -80,12 +80,7 @@ Public Class ClickTests
                    Send(Post_text(702, "idC", "https://youtu.be/PLAYME"))
                    Dim movie As String = "https://img.youtube.com/vi/PLAYME/sddefault.jpg"
                    Assert.True(WaitFor(Function() Box(movie) IsNot Nothing))
-                   Dim recorder As String = IO.Path.Combine(Bin, "code80.sh")
-                   Dim recorded As String = IO.Path.Combine(Bin, "code80.txt")
-                   IO.File.Delete(recorded)
-                   IO.File.WriteAllText(recorder, "#!/bin/sh" & vbLf & "echo ""$1"" >> '" & recorded & "'" & vbLf)
-                   Process.Start("chmod", "+x " & recorder).WaitForExit()
-                   Browser4movie = {New browser4moviestructure With {.sites = "youtu.be", .exePath = recorder}}
+                   Dim recorded As String = Movie_recorder("code80", "youtu.be")
                    view_movie_by_app = 1
                    wheel_last_longtime = 0
                    For Each code As Integer In {1, 3, 2}

@@ -172,12 +172,7 @@ Public Class ServiceTests
     <Fact>
     Public Sub J16_movies_go_to_their_browser_the_movie_window_or_the_system()
         UI.Run(Sub()
-                   Dim recorder As String = IO.Path.Combine(Bin, "movie_browser.sh")
-                   Dim recorded As String = IO.Path.Combine(Bin, "movie_browser.txt")
-                   IO.File.Delete(recorded)
-                   IO.File.WriteAllText(recorder, "#!/bin/sh" & vbLf & "echo ""$1"" > '" & recorded & "'" & vbLf)
-                   Process.Start("chmod", "+x " & recorder).WaitForExit()
-                   Browser4movie = {New browser4moviestructure With {.sites = "movies.example|clips.example", .exePath = recorder}}
+                   Dim recorded As String = Movie_recorder("movie_browser", "movies.example|clips.example")
                    play_movie("https://clips.example/v/1", "tag")
                    Assert.True(WaitFor(Function() IO.File.Exists(recorded) AndAlso IO.File.ReadAllText(recorded).Trim = "https://clips.example/v/1"))
                    Browser4movie = Nothing

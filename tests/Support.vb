@@ -124,4 +124,18 @@ Public Module Support
         Return CType(App.Controls("image" & index), Label)
     End Function
 
+    ''' <summary>
+    ''' Sets a Browser4movie entry for sites whose program records the URL it is started with; the
+    ''' file it records into.
+    ''' </summary>
+    Public Function Movie_recorder(ByVal name As String, ByVal sites As String) As String
+        Dim script As String = IO.Path.Combine(Bin, name & ".sh")
+        Dim recorded As String = IO.Path.Combine(Bin, name & ".txt")
+        IO.File.Delete(recorded)
+        IO.File.WriteAllText(script, "#!/bin/sh" & vbLf & "echo ""$1"" >> '" & recorded & "'" & vbLf)
+        Process.Start("chmod", "+x " & script).WaitForExit()
+        Global.ImageInClip.M_共通変数.Browser4movie = {New Global.ImageInClip.M_共通変数.browser4moviestructure With {.sites = sites, .exePath = script}}
+        Return recorded
+    End Function
+
 End Module

@@ -14,6 +14,8 @@ if [ -z "$DISPLAY" ]; then
 fi
 export MONO_IOMAP=all ComSpec="$PWD/stubs/cmd"
 runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
-mono "$runner" tests/bin/Debug/net48/ImageInClip.Tests.dll -noshadow -parallel none | tee tests/bin/xunit.out
+status=0
+mono --debug "$runner" tests/bin/Debug/net48/ImageInClip.Tests.dll -noshadow -parallel none | tee tests/bin/xunit.out || status=$?
 sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' tests/bin/xunit.out |
   { read -r t e f s; echo "$((t - e - f - s)) passed, $((e + f)) failed, $s skipped"; }
+exit $status
