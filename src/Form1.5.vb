@@ -377,29 +377,32 @@ next_refresh_anchor:
                 End If
             End If
         End If
-        If PictureBox_exchange_cues IsNot Nothing Then
-            For ii = 0 To PictureBox_exchange_cues.Length - 1
-                If PictureBox_exchange_cues(ii).deleted = 0 Then
-                    If PictureBox_exchange_cues(ii).img IsNot Nothing Then
-                        Try
-                            Dim img2 As Image = _PictureBox(PictureBox_exchange_cues(ii).idx).Image
-                            _PictureBox(PictureBox_exchange_cues(ii).idx).Image = PictureBox_exchange_cues(ii).img
-                            ' The old image is disposed only after the box holds the new one, so
-                            ' the box never displays a disposed image.
-                            If img2 IsNot Nothing Then
-                                img2.Dispose()
-                            End If
-                        Catch ex As Exception
-                            log1write("【エラー】ダウンロード画像の表示に失敗しました。" + ex.Message)
-                        End Try
+        ' Timer2 takes from the queue that the download threads fill, under the same lock.
+        SyncLock Me
+            If PictureBox_exchange_cues IsNot Nothing Then
+                For ii = 0 To PictureBox_exchange_cues.Length - 1
+                    If PictureBox_exchange_cues(ii).deleted = 0 Then
+                        If PictureBox_exchange_cues(ii).img IsNot Nothing Then
+                            Try
+                                Dim img2 As Image = _PictureBox(PictureBox_exchange_cues(ii).idx).Image
+                                _PictureBox(PictureBox_exchange_cues(ii).idx).Image = PictureBox_exchange_cues(ii).img
+                                ' The old image is disposed only after the box holds the new one, so
+                                ' the box never displays a disposed image.
+                                If img2 IsNot Nothing Then
+                                    img2.Dispose()
+                                End If
+                            Catch ex As Exception
+                                log1write("【エラー】ダウンロード画像の表示に失敗しました。" + ex.Message)
+                            End Try
+                        End If
+                        TvtComment_running = 1
+                        ' Each queue entry is handled once, even if it had no image or the swap
+                        ' failed.
+                        PictureBox_exchange_cues(ii).deleted = 1
                     End If
-                    TvtComment_running = 1
-                    ' Each queue entry is handled once, even if it had no image or the swap
-                    ' failed.
-                    PictureBox_exchange_cues(ii).deleted = 1
-                End If
-            Next
-        End If
+                Next
+            End If
+        End SyncLock
     End Sub
 
 

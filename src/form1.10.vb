@@ -395,30 +395,33 @@ Partial Public Class Form1
     End Sub
 
     Private Sub add_PictureBox_exchange_cues(idx As Integer, img As Image)
-        Dim target_idx As Integer = -1
+        ' The download threads add here while Timer2 takes from the queue, so both hold the lock.
+        SyncLock Me
+            Dim target_idx As Integer = -1
 
-        ' The first slot marked deleted = 1 is reused before the array grows by one, so freed
-        ' slots are filled first.
-        If Not PictureBox_exchange_cues Is Nothing Then
-            For i As Integer = 0 To PictureBox_exchange_cues.Length - 1
-                If PictureBox_exchange_cues(i).deleted = 1 Then
-                    target_idx = i
-                    Exit For '空きを見つけた場所に入れる
-                End If
-            Next
-        End If
-        If target_idx < 0 Then
-            If PictureBox_exchange_cues Is Nothing Then
-                target_idx = 0
-            Else
-                target_idx = PictureBox_exchange_cues.Length
+            ' The first slot marked deleted = 1 is reused before the array grows by one, so freed
+            ' slots are filled first.
+            If Not PictureBox_exchange_cues Is Nothing Then
+                For i As Integer = 0 To PictureBox_exchange_cues.Length - 1
+                    If PictureBox_exchange_cues(i).deleted = 1 Then
+                        target_idx = i
+                        Exit For '空きを見つけた場所に入れる
+                    End If
+                Next
             End If
-            ReDim Preserve PictureBox_exchange_cues(target_idx)
-        End If
+            If target_idx < 0 Then
+                If PictureBox_exchange_cues Is Nothing Then
+                    target_idx = 0
+                Else
+                    target_idx = PictureBox_exchange_cues.Length
+                End If
+                ReDim Preserve PictureBox_exchange_cues(target_idx)
+            End If
 
-        PictureBox_exchange_cues(target_idx).idx = idx
-        PictureBox_exchange_cues(target_idx).img = img
-        PictureBox_exchange_cues(target_idx).deleted = 0
+            PictureBox_exchange_cues(target_idx).idx = idx
+            PictureBox_exchange_cues(target_idx).img = img
+            PictureBox_exchange_cues(target_idx).deleted = 0
+        End SyncLock
 
     End Sub
 

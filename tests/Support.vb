@@ -54,9 +54,14 @@ Public Module Support
         AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() If Not tvtcomment.HasExited Then tvtcomment.Kill()
     End Sub
 
+    ''' <summary>
+    ''' Ends every process named tvtcomment, this run's and any left over.
+    ''' </summary>
     Public Sub Stop_tvtcomment()
-        tvtcomment.Kill()
-        tvtcomment.WaitForExit()
+        For Each p As Process In Process.GetProcessesByName("tvtcomment")
+            p.Kill()
+            p.WaitForExit()
+        Next
     End Sub
 
     Public Sub Save_picture(ByVal name As String, ByVal color As Color, Optional ByVal format As Imaging.ImageFormat = Nothing)
