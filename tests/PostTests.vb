@@ -87,7 +87,14 @@ Public Class PostTests
                    Assert.Empty(Urls_of(301))
                    Assert.Contains("ngUserはNG登録されています", Global.ImageInClip.M_ログ.log1)
 
+                   NG_urls = Nothing
+                   NG_urls_limit = 2
+                   NG_urls_add(local & "oldest.png", 0)
                    NG_urls_add(local & "gone.png", 0)
+                   NG_urls_add(local & "gone.png", 0)
+                   NG_urls_add(local & "newest.png", 0)
+                   NG_urls_limit = 1000
+                   Assert.Equal({local & "gone.png", local & "newest.png"}, NG_urls.Select(Function(x) x.url).ToArray)
                    Send(Post_text(302, "idS", local & "gone.png" & vbLf & local & "twice.png" & vbLf & local & "twice.png"))
                    Assert.Equal({local & "twice.png "}, Urls_of(302))
 
@@ -131,6 +138,14 @@ Public Class PostTests
                    Send(Post_text(502, "idT", Picture_url("newboard.png"), board:="ageboard2"))
                    Assert.Equal(-1, NG_urls_indexof(old_url))
                    Assert.True(NG_urls_indexof(kept_url) >= 0)
+
+                   ' delete_from = 1 counts from the display time, not the post time.
+                   Dim shown As Integer = Entry_index(Picture_url("newboard.png"))
+                   image_list(shown).utime = now_unix
+                   image_list(shown).viewtime = now_unix - 120
+                   delete_after_minutes = 1
+                   Assert.True(WaitFor(Function() image_list(shown).invisible = 1))
+                   delete_after_minutes = 0
                End Sub)
     End Sub
 
