@@ -9,7 +9,7 @@ if [ -z "$DISPLAY" ]; then
   export DISPLAY=:98
   sleep 1
   openbox & wm=$!
-  trap 'kill $wm $xvfb' EXIT
+  trap 'kill $wm; wait $wm; kill $xvfb' EXIT
   sleep 1
 fi
 export MONO_IOMAP=all ComSpec="$PWD/stubs/cmd"
