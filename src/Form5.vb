@@ -1,7 +1,6 @@
 Public Class Form5
 
     Private Sub Form5_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
-        log1write("動画ウィンドウで開きます。" & movie_URL)
         WebBrowser1.Navigate(movie_URL)
     End Sub
 

@@ -182,15 +182,7 @@ Module M_ライブラリ
     ''' GET on a background thread. The answer is not used, a failure is logged.
     ''' </summary>
     Public Sub SendWEBRequestTextAsync3(ByVal url As String)
-        Dim t As New Threading.Thread(Sub()
-                                          Try
-                                              Using wc As New Net.WebClient
-                                                  wc.DownloadString(url)
-                                              End Using
-                                          Catch ex As Exception
-                                              log1write("【エラー】" & url & "へのリクエストに失敗しました。" & ex.Message)
-                                          End Try
-                                      End Sub)
+        Dim t As New Threading.Thread(Sub() get_html_by_webclient(url, "UTF-8", "", 0))
         t.IsBackground = True
         t.Start()
     End Sub

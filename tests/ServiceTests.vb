@@ -22,7 +22,7 @@ Public Class ServiceTests
     End Function
 
     Private Shared Sub Near(ByVal expected As Color, ByVal actual As Color)
-        Assert.True(Math.Abs(CInt(expected.R) - actual.R) < 12 AndAlso Math.Abs(CInt(expected.G) - actual.G) < 12 AndAlso Math.Abs(CInt(expected.B) - actual.B) < 12, expected.ToString & " <> " & actual.ToString)
+        Assert.True(Is_near(expected, actual), expected.ToString & " <> " & actual.ToString)
     End Sub
 
     Private Shared Function Private_member(ByVal name As String) As Reflection.MemberInfo

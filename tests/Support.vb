@@ -120,9 +120,15 @@ Public Module Support
         Return WaitFor(Function()
                            Dim pb As PictureBox = Box(url)
                            If pb Is Nothing OrElse pb.Image Is Nothing Then Return False
-                           Dim c As Color = CType(pb.Image, Bitmap).GetPixel(pb.Image.Width - 2, pb.Image.Height - 2)
-                           Return Math.Abs(CInt(c.R) - color.R) < 12 AndAlso Math.Abs(CInt(c.G) - color.G) < 12 AndAlso Math.Abs(CInt(c.B) - color.B) < 12
+                           Return Is_near(color, CType(pb.Image, Bitmap).GetPixel(pb.Image.Width - 2, pb.Image.Height - 2))
                        End Function)
+    End Function
+
+    ''' <summary>
+    ''' Each channel within 11 of the expected one (JPEG and scaling move colours a little).
+    ''' </summary>
+    Public Function Is_near(ByVal expected As Color, ByVal actual As Color) As Boolean
+        Return Math.Abs(CInt(expected.R) - actual.R) < 12 AndAlso Math.Abs(CInt(expected.G) - actual.G) < 12 AndAlso Math.Abs(CInt(expected.B) - actual.B) < 12
     End Function
 
     Public Function Label_of(ByVal index As Integer) As Label
