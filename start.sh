@@ -16,6 +16,8 @@ if [ -z "$DISPLAY" ]; then
   Xvfb :99 -screen 0 1280x1024x24 & export DISPLAY=:99
   sleep 1
   openbox &
+  trayer --edge bottom --align right --widthtype pixel --width 200 --height 32 &
+  sleep 1
 fi
 export MONO_IOMAP=all ComSpec="$PWD/stubs/cmd"
 trap 'kill $(jobs -p) 2>/dev/null' EXIT

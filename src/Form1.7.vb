@@ -670,6 +670,9 @@ exit_b_null:
         Catch ex As Exception
 
         End Try
+        ' Mono's NotifyIcon is not added to components, so the tray icon is removed here; left to
+        ' the finalizer it calls X after the display is closed and ends the program with an error.
+        NotifyIcon1.Dispose()
 
         str2file(AppName & ".log", log1, "shift_jis", 1)
 
