@@ -219,6 +219,9 @@ Partial Public Class Form1
                                         Anchor_Text_last = ""
                                         Anchor_thread_num_str_last = ThreadNumber_str & "_" & ResNumber.ToString
                                         Anchor_text_list_wk = get_html_by_webclient("http://127.0.0.1:40033/WI_search_anchor.html?temp=" & ThreadNumber_str & "," & ResNumber.ToString & "," & (get_anchor - 1).ToString & ",1,1," & ita_name, "UTF-8", "", 0)
+                                        ' "failed" answers a thread or post the service does not
+                                        ' know, so the post keeps its own text.
+                                        If Anchor_text_list_wk.Trim = "failed" Then Anchor_text_list_wk = ""
 
                                         ' A reply that contains "<html" is not stored in the
                                         ' cache.

@@ -349,7 +349,7 @@ next_refresh_anchor:
         ' The slack is 10% of singleClick_ms, with a minimum of 25. With 500 ms, t is 50. A button
         ' release more than 550 ms after the press is treated as a long press, and the pending
         ' single click is dropped.
-        Dim t As Long = Long.Parse(singleClick_ms * 0.1)
+        Dim t As Long = singleClick_ms \ 10
         If t < 25 Then
             t = 25
         End If

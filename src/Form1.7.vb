@@ -299,7 +299,7 @@ exit_b_null:
                                         ' Block size is width / Mosaic_divide, e.g. 640 / 32 = 20
                                         ' px. An image narrower than Mosaic_divide gives 0, Mosaic
                                         ' throws, and the outer Catch posts the error image.
-                                        img_drawimage = Mosaic(img_drawimage.Clone, Int(img_drawimage.Width / Mosaic_divide))
+                                        img_drawimage = Mosaic(img_drawimage, Int(img_drawimage.Width / Mosaic_divide))
                                     End If
                                     Exit For
                                 End If
@@ -310,6 +310,8 @@ exit_b_null:
                     '' GIFはメモリーの解放時にエラーを起こすため、解放していない。(事後処理でファイル削除時に開放しているfileflush)
                     If _PictureBox_imageURL(pb_number) = (arr(1) & movie_url) Then
                         add_PictureBox_exchange_cues(Val(arr(0)), img_drawimage)
+                        ' The box now holds the image, and the image reads from ms.
+                        ms = Nothing
                     Else
                         M_ログ.log1write("ダウンロード処理中にPictureBoxが更新されたようです")
                         Try
@@ -354,14 +356,16 @@ exit_b_null:
             End If
         Catch ex As System.Exception
             M_ログ.log1write("【エラー】画像ダウンロード中にエラーが発生しました。url=" & arr(1) & " " & ex.Message)
-            add_PictureBox_exchange_cues(Val(arr(0)), image_error_jpg.Clone)
+            If _PictureBox_imageURL(pb_number) = (arr(1) & movie_url) Then
+                add_PictureBox_exchange_cues(Val(arr(0)), image_error_jpg.Clone)
+            End If
         Finally
 
             ' gifはメモリーの解放時にエラーを起こすため、解放していない。(事後処理でファイル削除時に開放しているfileflush)
             Try
-                ' Any URL containing "gif", case-insensitive, keeps its stream undisposed, as the
-                ' note above explains.
-                If arr(1).ToLower.IndexOf("gif") < 0 Then
+                ' A stream whose image went to a box is kept, and so is any whose URL contains
+                ' "gif", case-insensitive, as the note above explains.
+                If ms IsNot Nothing AndAlso arr(1).ToLower.IndexOf("gif") < 0 Then
                     ms.Dispose()
                 End If
             Catch ex As System.Exception
@@ -403,11 +407,12 @@ exit_b_null:
         For y As Integer = 0 To CInt(Math.Ceiling(CDbl(sourceBitmap.Height) / mosaicSize)) - 1
             'Mosaic処理の実行（ヨコ）
             For x As Integer = 0 To numWidth - 1
-                ' Block bounds, e.g. size 20, x = 2 covers columns 40..59.
+                ' Block bounds, e.g. size 20, x = 2 covers columns 40..59. Blocks at the right and
+                ' bottom edges stop at the image's last column and row.
                 Dim pointLeft As Integer = x * mosaicSize
-                Dim pointRight As Integer = pointLeft + mosaicSize - 1
+                Dim pointRight As Integer = Math.Min(pointLeft + mosaicSize, sourceBitmap.Width) - 1
                 Dim pointTop As Integer = y * mosaicSize
-                Dim pointBottom As Integer = pointTop + mosaicSize - 1
+                Dim pointBottom As Integer = Math.Min(pointTop + mosaicSize, sourceBitmap.Height) - 1
 
                 'Mosaic化する場所の画素値の合計をRGB値ごとに求める
                 Dim totalR As Integer = 0
@@ -424,8 +429,7 @@ exit_b_null:
                     XX_tmp = Y_tmp * sourceData.Stride + pointRight * 3
                     For X_tmp = YY_tmp To XX_tmp Step 3
 
-                        ' Skips bytes past the buffer, which the last row of blocks reaches when
-                        ' height is not a multiple of the block size.
+                        ' Skips bytes past the buffer.
                         If pixels.Length > X_tmp + 2 Then
                             ''' エラー Index が配列の境界外です。 2015/04/13
                             totalR += pixels(X_tmp)
@@ -437,9 +441,9 @@ exit_b_null:
                 Next
 
                 'Mosaic化する場所の画素値の平均を求める
-                Dim avgR As Double = totalR / (mosaicSize * mosaicSize)
-                Dim avgG As Double = totalG / (mosaicSize * mosaicSize)
-                Dim avgB As Double = totalB / (mosaicSize * mosaicSize)
+                Dim avgR As Double = totalR / ((pointRight - pointLeft + 1) * (pointBottom - pointTop + 1))
+                Dim avgG As Double = totalG / ((pointRight - pointLeft + 1) * (pointBottom - pointTop + 1))
+                Dim avgB As Double = totalB / ((pointRight - pointLeft + 1) * (pointBottom - pointTop + 1))
 
                 'Mosaic化する場所の画素値を平均値にする
                 For Y_tmp = pointTop To pointBottom
@@ -471,6 +475,10 @@ exit_b_null:
 
         'イメージの描画
         destinationGrapihcs.DrawImage(sourceBitmap, 0, 0)
+        ' Only the result is kept: the source image handed in is released with the copies.
+        destinationGrapihcs.Dispose()
+        sourceBitmap.Dispose()
+        sourceImage.Dispose()
 
         Return resultBitmap
 
@@ -492,21 +500,20 @@ exit_b_null:
             req.AutomaticDecompression = DecompressionMethods.GZip
 
             'サーバーからの応答を受信するためのWebResponseを取得
-            Dim res As System.Net.WebResponse = req.GetResponse()
+            Using res As System.Net.WebResponse = req.GetResponse()
 
-            '応答データを受信するためのStreamを取得
-            Dim resStream As Stream = res.GetResponseStream()
+                '応答データを受信するためのStreamを取得
+                Using resStream As Stream = res.GetResponseStream()
 
-            'データをすべて読み込む
-            Dim br As New System.IO.BinaryReader(resStream)
-            ' Without a Content-Length header ContentLength is -1, ReadBytes throws, and Nothing
-            ' is returned.
-            jpgdata = br.ReadBytes(CType(res.ContentLength, Integer))
-            br.Close()
+                    'データをすべて読み込む
+                    ' ContentLength is the compressed size, or -1, so the body is read to its end.
+                    Dim buf As New MemoryStream
+                    resStream.CopyTo(buf)
+                    jpgdata = buf.ToArray()
 
-            '閉じる
-            resStream.Close()
-            res.Close()
+                    '閉じる
+                End Using
+            End Using
         Catch GZip_ex As System.Exception
             M_ログ.log1write("【エラー】get_gzip_jpg内でエラーが発生しました。" & GZip_ex.Message)
         End Try

@@ -200,73 +200,51 @@ Partial Public Class Form1
 
     'ファイルに名前を付けて保存
     Private Sub FileSaveAs_Click(sender As Object, e As EventArgs) Handles FileSaveAs.Click
-        Dim puStrs() As String
-        ' This item also reads FileSave.Tag, so that tag must be set before either item is
-        ' clicked.
-        puStrs = Split(FileSave.Tag.ToString, "_|-")
-        If puStrs.Length >= 2 Then
-            Dim Num As Integer = Val(puStrs(0))
-            Dim filename As String = puStrs(1)
+        Try
+            Dim puStrs() As String
+            ' This item also reads FileSave.Tag, so that tag must be set before either item is
+            ' clicked.
+            puStrs = Split(FileSave.Tag.ToString, "_|-")
+            If puStrs.Length >= 2 Then
+                Dim Num As Integer = Val(puStrs(0))
+                Dim filename As String = puStrs(1)
 
-            If filename.IndexOf("iconjpg_") < 0 Then
-                If filename.IndexOf("?") > 0 And filename.IndexOf("format=jpg") > 0 Then
-                    filename = filename.Substring(0, filename.IndexOf("?")) & ".jpg"
-                End If
-                Dim sfd As New System.Windows.Forms.SaveFileDialog()
-                sfd.FileName = filename
-
-                ' The start folder is the last Save As folder, then SaveFolder_path, then C:\.
-                If SaveFolderAs_path.Length > 0 Then
-                    sfd.InitialDirectory = SaveFolderAs_path
-                Else
-                    If SaveFolder_path.Length > 0 Then
-                        sfd.InitialDirectory = SaveFolder_path
-                    Else
-                        sfd.InitialDirectory = "C:\"
+                If filename.IndexOf("iconjpg_") < 0 Then
+                    If filename.IndexOf("?") > 0 And filename.IndexOf("format=jpg") > 0 Then
+                        filename = filename.Substring(0, filename.IndexOf("?")) & ".jpg"
                     End If
-                End If
-                'ファイルフィルタリング
-                sfd.Filter = "すべてのファイル(*.*)|*.*"
-                sfd.FilterIndex = 2
+                    Dim sfd As New System.Windows.Forms.SaveFileDialog()
+                    sfd.FileName = filename
 
-                'タイトルを設定する
-                sfd.Title = "保存先のファイルを選択してください"
-                'ダイアログボックスを閲覧するときに、古いフォルダを復元する
-                sfd.RestoreDirectory = True
-                '既に存在するファイル名を指定したとき警告する
-                sfd.OverwritePrompt = True
-                '存在しないパスが指定されたとき警告を表示する
-                sfd.CheckPathExists = True
-                If sfd.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-                    ' The chosen folder is remembered for the next dialog. It is reset to empty
-                    ' when it does not exist, so the next dialog falls back again.
-                    SaveFolderAs_path = Path.GetDirectoryName(sfd.FileName)
-                    If folder_exist(SaveFolderAs_path) = 1 Then
-                        If Path.GetExtension(puStrs(1)) = ".gif" And puStrs.Length >= 3 Then
-                            '元がアニメーションgif
-                            If downloadClient Is Nothing Then
-                                downloadClient = New WebClient
-                                AddHandler downloadClient.DownloadFileCompleted, AddressOf downloadClient_DownloadFileCompleted
-                            End If
-                            Dim uri As Uri = New Uri(puStrs(2))
-                            log1write(sfd.FileName & "として保存します")
-                            downloadClient_filename = sfd.FileName
-                            downloadClient_url = puStrs(2)
-                            downloadClient.DownloadFileAsync(uri, sfd.FileName)
+                    ' The start folder is the last Save As folder, then SaveFolder_path, then C:\.
+                    If SaveFolderAs_path.Length > 0 Then
+                        sfd.InitialDirectory = SaveFolderAs_path
+                    Else
+                        If SaveFolder_path.Length > 0 Then
+                            sfd.InitialDirectory = SaveFolder_path
                         Else
-                            Dim sfd_filename As String = sfd.FileName
-                            ' Only the name used for writing loses its query. The messages still
-                            ' show the name as chosen.
-                            If sfd_filename.IndexOf("?") > 0 And sfd_filename.IndexOf("format=jpg") > 0 Then
-                                sfd_filename = sfd_filename.Substring(0, sfd_filename.IndexOf("?")) & ".jpg"
-                            End If
-                            Try
-                                _PictureBox(Num).Image.Save(sfd_filename, Imaging.ImageFormat.Jpeg)
-                                show_warning(sfd.FileName & "を保存しました")
-                                log1write(sfd.FileName & "を保存しました")
-                            Catch ex As Exception
-                                log1write("エラーが発生したためURLからダウンロードして保存を試みます。" & ex.Message)
-                                If file_exist(sfd.FileName) = 1 Then DeleteFile(sfd.FileName)
+                            sfd.InitialDirectory = "C:\"
+                        End If
+                    End If
+                    'ファイルフィルタリング
+                    sfd.Filter = "すべてのファイル(*.*)|*.*"
+                    sfd.FilterIndex = 2
+
+                    'タイトルを設定する
+                    sfd.Title = "保存先のファイルを選択してください"
+                    'ダイアログボックスを閲覧するときに、古いフォルダを復元する
+                    sfd.RestoreDirectory = True
+                    '既に存在するファイル名を指定したとき警告する
+                    sfd.OverwritePrompt = True
+                    '存在しないパスが指定されたとき警告を表示する
+                    sfd.CheckPathExists = True
+                    If sfd.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                        ' The chosen folder is remembered for the next dialog. It is reset to empty
+                        ' when it does not exist, so the next dialog falls back again.
+                        SaveFolderAs_path = Path.GetDirectoryName(sfd.FileName)
+                        If folder_exist(SaveFolderAs_path) = 1 Then
+                            If Path.GetExtension(puStrs(1)) = ".gif" And puStrs.Length >= 3 Then
+                                '元がアニメーションgif
                                 If downloadClient Is Nothing Then
                                     downloadClient = New WebClient
                                     AddHandler downloadClient.DownloadFileCompleted, AddressOf downloadClient_DownloadFileCompleted
@@ -276,19 +254,45 @@ Partial Public Class Form1
                                 downloadClient_filename = sfd.FileName
                                 downloadClient_url = puStrs(2)
                                 downloadClient.DownloadFileAsync(uri, sfd.FileName)
-                            End Try
+                            Else
+                                Dim sfd_filename As String = sfd.FileName
+                                ' Only the name used for writing loses its query. The messages still
+                                ' show the name as chosen.
+                                If sfd_filename.IndexOf("?") > 0 And sfd_filename.IndexOf("format=jpg") > 0 Then
+                                    sfd_filename = sfd_filename.Substring(0, sfd_filename.IndexOf("?")) & ".jpg"
+                                End If
+                                Try
+                                    _PictureBox(Num).Image.Save(sfd_filename, Imaging.ImageFormat.Jpeg)
+                                    show_warning(sfd.FileName & "を保存しました")
+                                    log1write(sfd.FileName & "を保存しました")
+                                Catch ex As Exception
+                                    log1write("エラーが発生したためURLからダウンロードして保存を試みます。" & ex.Message)
+                                    If file_exist(sfd.FileName) = 1 Then DeleteFile(sfd.FileName)
+                                    If downloadClient Is Nothing Then
+                                        downloadClient = New WebClient
+                                        AddHandler downloadClient.DownloadFileCompleted, AddressOf downloadClient_DownloadFileCompleted
+                                    End If
+                                    Dim uri As Uri = New Uri(puStrs(2))
+                                    log1write(sfd.FileName & "として保存します")
+                                    downloadClient_filename = sfd.FileName
+                                    downloadClient_url = puStrs(2)
+                                    downloadClient.DownloadFileAsync(uri, sfd.FileName)
+                                End Try
+                            End If
+                        Else
+                            MsgBox("【エラー】フォルダ " & SaveFolderAs_path & "が存在しません")
+                            SaveFolderAs_path = ""
                         End If
-                    Else
-                        MsgBox("【エラー】フォルダ " & SaveFolderAs_path & "が存在しません")
-                        SaveFolderAs_path = ""
+
                     End If
-
+                Else
+                    MsgBox("動画の保存には対応していません")
                 End If
-            Else
-                MsgBox("動画の保存には対応していません")
             End If
-        End If
 
+        Catch ex As Exception
+            MsgBox("【エラー】FileSaveAs_Clickでエラーが発生しました。" & ex.Message)
+        End Try
     End Sub
 
     'gif画像保存 ダウンロードメソッドの完了時の処理

@@ -112,8 +112,8 @@ Partial Public Class Form1
         Else
             act_RegKey.SetValue(Path.GetFileName(Application.ExecutablePath), Emlator_value)
             act_RegKey.SetValue(Path.GetFileName(a_path_exe_host), Emlator_value)
-            act_RegKey.Close()
         End If
+        act_RegKey.Close()
 
     End Sub
 

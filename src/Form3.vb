@@ -1129,10 +1129,9 @@ Public Class Form3
                             LabelResTextHighLight.Font = res_font
 
                             LabelResText.Text = resText
+                            LabelResText.Font = res_font
                             If ResTextHighLight_ON = 1 Then
                                 LabelResText.Text = edit_rtext_for_highlight2(resText)
-                            Else
-                                LabelResText.Font = res_font
                             End If
 
                             LabelResTextShadow.Text = resText
@@ -1416,7 +1415,7 @@ Public Class Form3
         Dim tmp_list As String() = Split(correct_me_tag.ToString, "_|-")
 
         If tmp_list.Length >= 3 Then
-            If IsNumeric(tmp_list(1)) Then
+            If IsNumeric(tmp_list(1)) AndAlso Val(tmp_list(1)) >= 0 Then
                 Dim copy_text = image_list(Val(tmp_list(1))).ResText
                 Try
                     Clipboard.SetText(copy_text)
@@ -1434,7 +1433,7 @@ Public Class Form3
     Private Sub これにレスToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles これにレスToolStripMenuItem.Click
         Dim tmp_list As String() = Split(correct_me_tag.ToString, "_|-")
         If tmp_list.Length >= 3 Then
-            If IsNumeric(tmp_list(1)) Then
+            If IsNumeric(tmp_list(1)) AndAlso Val(tmp_list(1)) >= 0 Then
                 Dim thread_number = image_list(Val(tmp_list(1))).ThreadNumber_str
                 Dim res_number = image_list(Val(tmp_list(1))).ResNumber
                 ' The anchor text is built from the post number and thread number and sent
@@ -1449,7 +1448,7 @@ Public Class Form3
     ''' Left and right buttons use the MoucePictureClickedSelect codes, while middle and X buttons
     ''' use the MouceClickedSelect codes.
     ''' </summary>
-    Private Sub TopResText_MouseClick(sender As Object, e As MouseEventArgs) Handles LabelResText.MouseClick
+    Private Sub TopResText_MouseClick(sender As Object, e As MouseEventArgs)
         If e.Button = MouseButtons.Right Then
             Call MoucePictureClickedSelect(form3RightClicked_do)
         ElseIf e.Button = MouseButtons.Left Then
@@ -1463,11 +1462,11 @@ Public Class Form3
         End If
     End Sub
 
-    Private Sub TopResText_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles LabelResText.MouseDoubleClick
+    Private Sub TopResText_MouseDoubleClick(sender As Object, e As MouseEventArgs)
         Call MouceClickedSelect(form3DoubleClicked_do)
     End Sub
 
-    Private Sub TopResText_MouseDown(sender As Object, e As MouseEventArgs) Handles LabelResText.MouseDown
+    Private Sub TopResText_MouseDown(sender As Object, e As MouseEventArgs)
         If (e.Button And MouseButtons.Left) = MouseButtons.Left Then
             ' Mouse position within the clicked control, used as the anchor for dragging or
             ' scrolling.
@@ -1475,11 +1474,11 @@ Public Class Form3
         End If
     End Sub
 
-    Private Sub TopResText_MouseHover(sender As Object, e As EventArgs) Handles LabelResText.MouseHover
+    Private Sub TopResText_MouseHover(sender As Object, e As EventArgs)
         form3CloseSec_utime = time2unix(Now)
     End Sub
 
-    Private Sub TopResText_MouseMove(sender As Object, e As MouseEventArgs) Handles LabelResText.MouseMove
+    Private Sub TopResText_MouseMove(sender As Object, e As MouseEventArgs)
         If form3_drag_on = 1 Then
             If (e.Button And MouseButtons.Left) = MouseButtons.Left Then
                 Me.Left = Me.Left + (e.X - Me.mousePoint.X)

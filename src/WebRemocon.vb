@@ -326,7 +326,7 @@ Public Class WebRemocon
                     Else
                         th_sent_flag = 1
                     End If
-                    If th_sent_flag > 0 Then
+                    If th_sent_flag > 0 And th_para.Length >= 2 Then
                         phy_path = _wwwroot.TrimEnd("\") & "\" & th_para(1).Replace("/", "\")
                     End If
                 End If
@@ -382,6 +382,7 @@ Public Class WebRemocon
 
                             Dim ic As New ImageConverter
                             Dim imgbytes As Byte() = DirectCast(ic.ConvertTo(img, GetType(Byte())), Byte())
+                            img.Dispose()
                             Try
                                 objRes.OutputStream.Write(imgbytes, 0, imgbytes.Length)
                             Catch ex As Exception
@@ -462,6 +463,7 @@ close_response:
             If image IsNot Nothing Then
                 Dim ic As New ImageConverter
                 rtn = DirectCast(ic.ConvertTo(image, GetType(Byte())), Byte())
+                image.Dispose()
             Else
                 log1write("【エラー】" & url & "のサムネイル作成に失敗しました[1]")
             End If
@@ -511,9 +513,10 @@ close_response:
 
                                 If psi.Arguments.Length > 3 Then
                                     Try
-                                        Dim p As Process = Process.Start(psi)
-                                        ppo = p.StandardError.ReadToEnd
-                                        p.WaitForExit(10000)
+                                        Using p As Process = Process.Start(psi)
+                                            ppo = p.StandardError.ReadToEnd
+                                            p.WaitForExit(10000)
+                                        End Using
                                     Catch ex As Exception
                                         log1write("【エラー】ffprobe.exeの実行に失敗しました")
                                     End Try
@@ -530,7 +533,7 @@ close_response:
                                 While p2 > 0 And tmp.Length > 0
                                     Dim tmp2 As String() = tmp.Split(",")
                                     For i = 0 To tmp2.Length - 1
-                                        Dim resol As String() = tmp2(i).Trim.Split("x")
+                                        Dim resol As String() = tmp2(i).Trim.Split(" ")(0).Split("x")
                                         If resol.Length = 2 AndAlso (IsNumeric(resol(0)) And IsNumeric(resol(1))) Then
                                             If Val(resol(0)) > 0 And Val(resol(0)) < 12000 And Val(resol(1)) > 0 And Val(resol(1)) < 12000 Then
                                                 movie_x = CInt(Val(resol(0)))
@@ -572,34 +575,35 @@ finish_resolution_spec:
 
                     Try
                         'ffmpeg.exeを指定する場合は元の実行ファイル名を上書き指定
-                        Dim ffp As New Process()
-                        ffp.StartInfo.FileName = BB_thumbnail_ffmpeg_path
+                        Using ffp As New Process()
+                            ffp.StartInfo.FileName = BB_thumbnail_ffmpeg_path
 
-                        'コマンドライン引数を作成
-                        Dim ffpara As String = BB_thumbnail_ffmpeg_para
-                        ffpara = ffpara.Replace("%SEC%", ss.ToString)
-                        ffpara = ffpara.Replace("%TSPATH%", """" & tspath & """")
-                        ffpara = ffpara.Replace("%WIDTH%", w.ToString)
-                        ffpara = ffpara.Replace("%HEIGHT%", h.ToString)
-                        ffpara = ffpara.Replace("%OUTPUT%", "pipe:1")
+                            'コマンドライン引数を作成
+                            Dim ffpara As String = BB_thumbnail_ffmpeg_para
+                            ffpara = ffpara.Replace("%SEC%", ss.ToString)
+                            ffpara = ffpara.Replace("%TSPATH%", """" & tspath & """")
+                            ffpara = ffpara.Replace("%WIDTH%", w.ToString)
+                            ffpara = ffpara.Replace("%HEIGHT%", h.ToString)
+                            ffpara = ffpara.Replace("%OUTPUT%", "pipe:1")
 
-                        log1write("【MP4サムネイル】""" & BB_thumbnail_ffmpeg_path & """ " & ffpara)
+                            log1write("【MP4サムネイル】""" & BB_thumbnail_ffmpeg_path & """ " & ffpara)
 
-                        ffp.StartInfo.Arguments = ffpara
-                        'プロセス出力を受け取り    
-                        ffp.StartInfo.RedirectStandardOutput = True
-                        'ウインドウを表示しない    
-                        ffp.StartInfo.CreateNoWindow = True
-                        'シェル機能を使用しない    
-                        ffp.StartInfo.UseShellExecute = False
+                            ffp.StartInfo.Arguments = ffpara
+                            'プロセス出力を受け取り    
+                            ffp.StartInfo.RedirectStandardOutput = True
+                            'ウインドウを表示しない    
+                            ffp.StartInfo.CreateNoWindow = True
+                            'シェル機能を使用しない    
+                            ffp.StartInfo.UseShellExecute = False
 
-                        'プロセス開始    
-                        ffp.Start()
+                            'プロセス開始    
+                            ffp.Start()
 
-                        'プロセスの標準出力のStreamから画像を取得    
-                        rtn = Image.FromStream(ffp.StandardOutput.BaseStream)
-                        ffp.Close()
-                        ffp.Dispose()
+                            'プロセスの標準出力のStreamから画像を取得    
+                            rtn = Image.FromStream(ffp.StandardOutput.BaseStream)
+                            ffp.Close()
+                            ffp.Dispose()
+                        End Using
                     Catch ex As Exception
                         log1write("【エラー】F_make_thumbnail2内でエラーが発生しました。" & ex.Message)
                     End Try

@@ -206,10 +206,10 @@ Partial Public Class Form1
     End Sub
 
     Public Sub set_PictureBox_image(idx As Integer, img As Image)
-        ' The old image is taken before the placeholder is set and is disposed only afterwards, so
+        ' The old image is taken before the new one is set and is disposed only afterwards, so
         ' the PictureBox never paints a disposed image.
         Dim target_img As Image = _PictureBox(idx).Image
-        _PictureBox(idx).Image = My.Resources.video_loading
+        _PictureBox(idx).Image = img
 
         If Not target_img Is Nothing Then
             target_img.Dispose()

@@ -76,6 +76,13 @@ Public Class ClickTests
                    Assert.Contains("【エラー】データを関連付けされたアプリでのオープン中にエラーが発生しました。name=" & Box(urls(2)).Name, Global.ImageInClip.M_ログ.log1)
                    App.MouceClickedSelect(Box(urls(2)).Name, 3)
                    Assert.Contains("【エラー】MouseClickedSelect内Case3でエラーが発生しました。name=" & Box(urls(2)).Name, Global.ImageInClip.M_ログ.log1)
+                   singleClick_ms = 305
+                   For Each handler As String In {"MouseDownPicture", "MouseUpPicture"}
+                       Pump(50)
+                       GetType(ImageInClip.Form1).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(App, {Box(urls(2)), New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+                   Next
+                   Assert.True(WaitFor(Function() Viewer_shows(urls(2))))
+                   singleClick_ms = 300
 
                    Send(Post_text(702, "idC", "https://youtu.be/PLAYME"))
                    Dim movie As String = "https://img.youtube.com/vi/PLAYME/sddefault.jpg"
@@ -112,6 +119,29 @@ Public Class ClickTests
                    Dim saved_gif As String = IO.Path.Combine(SaveFolder_path, "menu.gif")
                    Assert.True(WaitFor(Function() Global.ImageInClip.M_ログ.log1.Contains(saved_gif.Replace("/menu.gif", "\menu.gif") & "を保存しました")))
                    Assert.Equal(IO.File.ReadAllBytes(IO.Path.Combine(Html, "menu.gif")), IO.File.ReadAllBytes(saved_gif))
+
+                   ' Save As is answered with the dialog's own Save button; a failed save shows its message.
+                   Dim messages As Integer = 0
+                   Dim answer As New Timer With {.Interval = 200}
+                   AddHandler answer.Tick, Sub()
+                                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
+                                                   If f.GetType.Name = "MessageBoxForm" Then
+                                                       messages += 1
+                                                       f.Close()
+                                                   ElseIf f.Modal Then
+                                                       f.Controls.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
+                                                   End If
+                                               Next
+                                           End Sub
+                   answer.Start()
+                   SaveFolderAs_path = Bin
+                   App.FileSave.Tag = "999_|-saveas.png"
+                   Try
+                       App.FileSaveAs.PerformClick()
+                   Finally
+                       answer.Dispose()
+                   End Try
+                   Assert.Equal(1, messages)
 
                    menu_on(urls(0))
                    App.画像情報をクリップボードへコピーコピーToolStripMenuItem.PerformClick()
@@ -183,12 +213,30 @@ Public Class ClickTests
                    Viewer().scroll_ResText_by_wheel(-100000)
                    Assert.Equal(top + 120, Viewer().LabelResTextShadow6.Top)
 
+                   ResTextHighLight_ON = 0
+                   Viewer().set_tooltip()
+                   ResTextHighLight_ON = 1
                    Viewer().重なるレスを表示非表示ToolStripMenuItem.PerformClick()
                    Assert.Equal(0, form3_ResText_ON)
                    Assert.Equal("", Viewer().LabelResTextShadow.Text)
+                   form3_ResText_font = "ＭＳ ゴシック, 20pt, style=Bold"
                    App.重なるレスを表示非表示ToolStripMenuItem.PerformClick()
                    Assert.Equal(1, form3_ResText_ON)
                    Assert.Contains("本文721", Viewer().LabelResTextShadow.Text)
+                   Assert.Equal(20, Viewer().LabelResText.Font.Size)
+                   Assert.Equal(Viewer().LabelResTextHighLight.Font, Viewer().LabelResText.Font)
+                   form3_ResText_font = "ＭＳ ゴシック, 10, style=Bold"
+                   form3LeftClicked_do = 3
+                   GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Viewer().LabelResText, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+                   Assert.Equal(0, form3_ResText_ON)
+                   form3LeftClicked_do = 0
+                   App.重なるレスを表示非表示ToolStripMenuItem.PerformClick()
+                   Dim shown_tag As Object = Viewer().Tag
+                   Viewer().Tag = "image0_|-0_|-" & Picture_url("gone.png")
+                   Viewer().レス内容をコピーToolStripMenuItem.PerformClick()
+                   Viewer().これにレスToolStripMenuItem.PerformClick()
+                   Assert.Equal("image0_|--1_|-" & Picture_url("gone.png"), Viewer().Tag)
+                   Viewer().Tag = shown_tag
 
                    Viewer().保存ToolStripMenuItem.PerformClick()
                    Assert.True(IO.File.Exists(IO.Path.Combine(SaveFolder_path, IO.Path.GetFileName(urls(1)))))

@@ -34,6 +34,9 @@ Public Class PostTests
                    Assert.True(Shows(url, green))
                    Assert.True(WaitFor(Function() Label_of(i).Text = "【101】" AndAlso Label_of(i).Visible))
                    label_show_ResNumber = 2
+                   Dim handed As New Bitmap(8, 8)
+                   App.set_PictureBox_image(image_list(i).PictureBoxIndex, handed)
+                   Assert.Same(handed, Box(url).Image)
                End Sub)
     End Sub
 

@@ -71,7 +71,7 @@ Public Class ServiceTests
     <Fact>
     Public Sub J3_mp4_thumbnails_are_made_by_ffmpeg_sized_by_ffprobe_or_fall_back()
         UI.Run(Sub()
-                   Dim ffmpeg As Process = Process.Start("ffmpeg", "-loglevel error -y -f lavfi -i testsrc=size=320x240:rate=10 -t 2 -vf setsar=0 -pix_fmt yuv420p " & IO.Path.Combine(Html, "clip.mp4"))
+                   Dim ffmpeg As Process = Process.Start("ffmpeg", "-loglevel error -y -f lavfi -i testsrc=size=320x240:rate=10 -t 2 -pix_fmt yuv420p " & IO.Path.Combine(Html, "clip.mp4"))
                    ffmpeg.WaitForExit()
                    BB_thumbnail_ffmpeg_path = "/usr/bin/ffmpeg"
                    BB_thumbnail_ffprobe_path = "/usr/bin/ffprobe"
@@ -111,6 +111,8 @@ Public Class ServiceTests
                        Assert.Equal("■ アンカースレ." & vbCrLf & "【1】　　　aaa" & vbCrLf & "画像" & vbCrLf & Picture_url("anc1.png") & vbCrLf & "=======================" & vbCrLf & "【2】　　　bbb" & vbCrLf & ">>1 すごい" & vbCrLf, image_list(i).ResText)
                        Assert.Contains("アンカー情報をTVRVLauncherから取得しました", Global.ImageInClip.M_ログ.log1)
                        Assert.Equal(0, image_list(i).ResText_utime)
+                       Send(Post_text(9, "eee", Picture_url("anc4.png"), thread:="1744444444"))
+                       Assert.Equal("■ テストスレ." & vbCrLf & "【9】　　　eee" & vbCrLf & Picture_url("anc4.png"), image_list(Entry_index(Picture_url("anc4.png"))).ResText)
 
                        IO.File.AppendAllText(thread1, "名無し<>sage<>2026/12/15 ID:ddd<> &gt;&gt;1 追加 <>" & vbLf)
                        CType(Private_member("refresh_anchor"), Reflection.MethodInfo).Invoke(App, Nothing)
