@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 Imports System.Threading
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form

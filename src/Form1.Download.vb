@@ -1,4 +1,3 @@
-Imports System.Threading
 Imports System.Net
 Imports System.IO
 Imports System.Drawing.Imaging

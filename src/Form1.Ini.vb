@@ -1,11 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports System.ComponentModel
-Imports System.Runtime.CompilerServices
-Imports System.Windows.Forms.VisualStyles.VisualStyleElement.ProgressBar
 Imports System.Web
-Imports System.Security.Cryptography
 
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form

@@ -1,4 +1,3 @@
-Imports System.Net.Http    ' .Net Framework 4.5から导入。
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 

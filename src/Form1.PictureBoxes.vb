@@ -1,7 +1,4 @@
 Imports System.IO
-Imports System.Runtime.CompilerServices
-Imports System.Threading
-Imports Microsoft.VisualBasic.CompilerServices
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 

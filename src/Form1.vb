@@ -1,7 +1,5 @@
-Imports System.ComponentModel
 Imports System.Net
 Imports System.IO
-Imports VB = Microsoft.VisualBasic
 Imports System.Threading
 Imports Microsoft.Win32
 

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Runtime.InteropServices
 
 Public Class Form3
     Private mousePoint As Drawing.Point
