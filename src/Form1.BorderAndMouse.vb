@@ -97,7 +97,7 @@ Partial Public Class Form1
                 img = _PictureBox(i).Image
                 ' The old image is disposed only after the box holds the new one, so the box never
                 ' shows a disposed image.
-                _PictureBox(i).Image = CType(newBitmap, System.Drawing.Image)
+                _PictureBox(i).Image = newBitmap
                 If Not img Is Nothing Then
                     img.Dispose()
                 End If
@@ -169,7 +169,7 @@ Partial Public Class Form1
                     Dim i = 0
                     If Not _PictureBox Is Nothing Then
                         For pb_Index As Integer = 0 To _PictureBox.Length() - 1
-                            Dim X = Split(_PictureBox(pb_Index).Name.ToString, "_|-")
+                            Dim X = Split(_PictureBox(pb_Index).Name, "_|-")
                             If X.Length >= 3 Then
                                 If X(2).Trim.Length() > 0 Then
                                     For il_Index As Integer = 0 To image_list.Length() - 1
@@ -322,11 +322,10 @@ Partial Public Class Form1
 
     Public Sub Reload_Image(tag_str As String)
         Dim get_i_Index As String
-        Dim tmp2 As String = tag_str.ToString()
         ' The text between "image" and the first "_|-" is the PictureBox index.
-        get_i_Index = Instr_pickup(tmp2, "image", "_|-", 0, Integer.MaxValue)
+        get_i_Index = Instr_pickup(tag_str, "image", "_|-", 0, Integer.MaxValue)
         If IsNumeric(get_i_Index) Then
-            Dim X = Split(tag_str.ToString, "_|-")
+            Dim X = Split(tag_str, "_|-")
             If X.Length >= 3 Then
                 If Val(X(1)) >= 0 Then '画像一覧のimage_listインデックス
                     Dim img_url As String = image_list(Val(X(1))).url

@@ -552,7 +552,7 @@ exit_b_null:
 
         ' A user close without the Quit menu minimizes instead. Closing an already minimized form
         ' proceeds.
-        If force_close = 0 And e.CloseReason.ToString = "UserClosing" Then
+        If force_close = 0 And e.CloseReason = CloseReason.UserClosing Then
             If Not (Me.WindowState = System.Windows.Forms.FormWindowState.Minimized) Then
                 e.Cancel = True
                 Me.WindowState = FormWindowState.Minimized

@@ -33,7 +33,7 @@ Partial Public Class Form1
         ' If the copy failed, the file still does not exist, so lines stays Nothing and no setting
         ' is read.
         If file_exist(AppName & ".ini") = 1 Then
-            lines = DirectCast(file2line(AppName & ".ini", "shift_jis"), String())
+            lines = file2line(AppName & ".ini", "shift_jis")
         End If
 
         Try

@@ -20,7 +20,7 @@ Partial Public Class Form1
             Dim sw As RECT
 
             If hWnd2 <> 0 Then
-                If GetWindowRect(CType(hWnd2, Integer), sw) = 1 Then
+                If GetWindowRect(hWnd2, sw) = 1 Then
                     ' Any state other than Normal (0), such as minimized or maximized, is rejected
                     ' so those bounds never become the saved position.
                     If WindowState <> 0 Then

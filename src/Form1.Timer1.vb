@@ -606,8 +606,8 @@ Partial Public Class Form1
             Dim tmp_wk() As String = Split(fname_wk, "_|-")
             If tmp_wk.Length >= 3 AndAlso (tmp_wk(0).Length = 0 And tmp_wk(2).Length > 0) AndAlso _PictureBox IsNot Nothing Then
                 For ii As Integer = 0 To _PictureBox.Length - 1
-                    If _PictureBox(ii).Name.ToString.IndexOf("_|-" & tmp_wk(2)) > 0 Then
-                        fname_wk = _PictureBox(ii).Name.ToString
+                    If _PictureBox(ii).Name.IndexOf("_|-" & tmp_wk(2)) > 0 Then
+                        fname_wk = _PictureBox(ii).Name
                         If debug_mode > 0 Then
                             log1write("■■ビューア表示設定タグを補正しました。tag=" & fname_wk)
                         End If
@@ -734,7 +734,7 @@ Partial Public Class Form1
                                 For jj As Integer = 0 To _PictureBox.Length - 1
                                     ' Picture box names carry the list index between separators,
                                     ' for example "_|-3_|-".
-                                    If _PictureBox(jj).Name.ToString.IndexOf("_|-" & ii.ToString() & "_|-") > 0 Then
+                                    If _PictureBox(jj).Name.IndexOf("_|-" & ii.ToString() & "_|-") > 0 Then
                                         pnum = jj
                                         Exit For
                                     End If

@@ -247,7 +247,7 @@ Public Class Form3
         warn = 0
         tmp_str = ""
         ' Looks the window up by its current title, which set_tooltip changes to the image name.
-        hWnd = FindWindow(Nothing, Me.Text.ToString) 'ウインドウ(フォーム)のハンドル取得
+        hWnd = FindWindow(Nothing, Me.Text) 'ウインドウ(フォーム)のハンドル取得
 
         If hWnd <> 0 Then     'ハンドルの取得
             If GetWindowRect(hWnd, r) = 1 Then                     'ウインドウ自体のRECT構造体を取得
@@ -447,7 +447,7 @@ Public Class Form3
     End Sub
 
     Private Sub 保存ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 保存ToolStripMenuItem.Click
-        Dim tmp_list As String() = Split(correct_me_tag.ToString, "_|-")
+        Dim tmp_list As String() = Split(correct_me_tag, "_|-")
 
         If tmp_list.Length >= 3 Then
             Dim save_path = SaveFolder_path
@@ -483,7 +483,7 @@ Public Class Form3
     End Sub
 
     Private Sub 名前を付けて保存ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 名前を付けて保存ToolStripMenuItem.Click
-        Dim tmp_list As String() = Split(correct_me_tag.ToString, "_|-")
+        Dim tmp_list As String() = Split(correct_me_tag, "_|-")
 
         If tmp_list.Length >= 3 Then
             Dim filename = System.IO.Path.GetFileName(tmp_list(2))
@@ -817,7 +817,7 @@ Public Class Form3
     Public Sub scroll_ResText_by_wheel(delta As Integer)
 
         '重なり回避コード 上下スクロール時の文字が重なり合う問題を回避
-        If LabelResTextShadow6.Text.ToString.Length > 0 Then
+        If LabelResTextShadow6.Text.Length > 0 Then
             ' Drawing of PictureBox1 and all overlay labels is suspended while the stack moves, so
             ' the old and new text do not overlap on screen.
             Call C_Win32_MouseKey.BeginControlUpdate(PictureBox1)            '重なり回避　pictureboxに対して実行で配下のコントロールへ効果
@@ -1180,7 +1180,7 @@ Public Class Form3
         Else
             ' Restores the default title. F_window_location_set finds the window by this exact
             ' text.
-            If Me.Text.ToString <> "画像 ImageInClip" Then
+            If Me.Text <> "画像 ImageInClip" Then
                 Me.Text = "画像 ImageInClip"
             End If
         End If
@@ -1411,7 +1411,7 @@ Public Class Form3
     End Sub
 
     Private Sub レス内容をコピーToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles レス内容をコピーToolStripMenuItem.Click
-        Dim tmp_list As String() = Split(correct_me_tag.ToString, "_|-")
+        Dim tmp_list As String() = Split(correct_me_tag, "_|-")
 
         If tmp_list.Length >= 3 Then
             If IsNumeric(tmp_list(1)) AndAlso Val(tmp_list(1)) >= 0 Then
@@ -1430,7 +1430,7 @@ Public Class Form3
     End Sub
 
     Private Sub これにレスToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles これにレスToolStripMenuItem.Click
-        Dim tmp_list As String() = Split(correct_me_tag.ToString, "_|-")
+        Dim tmp_list As String() = Split(correct_me_tag, "_|-")
         If tmp_list.Length >= 3 Then
             If IsNumeric(tmp_list(1)) AndAlso Val(tmp_list(1)) >= 0 Then
                 Dim thread_number = image_list(Val(tmp_list(1))).ThreadNumber_str
@@ -1489,7 +1489,7 @@ Public Class Form3
             If (e.Button And MouseButtons.Left) = MouseButtons.Left Then
 
                 '重なり回避コード 上下スクロール時の文字が重なり合う問題を回避
-                If LabelResTextShadow6.Text.ToString.Length > 0 Then
+                If LabelResTextShadow6.Text.Length > 0 Then
                     Call C_Win32_MouseKey.BeginControlUpdate(PictureBox1)            '重なり回避　pictureboxに対して実行で配下のコントロールへ効果
                     Dim scroll_weight As Double = 1.0
                     Dim up_down As Integer = Int((e.Y - mousePoint.Y) * scroll_weight)
