@@ -21,9 +21,9 @@ Partial Public Class Form1
 
             If hWnd2 <> 0 Then
                 If GetWindowRect(hWnd2, sw) = 1 Then
-                    ' Any state other than Normal (0), such as minimized or maximized, is rejected
-                    ' so those bounds never become the saved position.
-                    If WindowState <> 0 Then
+                    ' Any state other than Normal, such as minimized or maximized, is rejected so
+                    ' those bounds never become the saved position.
+                    If WindowState <> FormWindowState.Normal Then
                         err_flg = 1
                     End If
                     ' Windows places minimized windows far off screen, so a very negative Top is

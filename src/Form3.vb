@@ -391,8 +391,8 @@ Public Class Form3
     ' タイトルバーは下0+枠サイズ 4
     ' ウィンドウの枠は+4 だけどセカンドモニタのシーク数は違う
     Public Sub F_hidden_titlebar()
-        ' FormBorderStyle 0 is None, so a second call does not shift the window again.
-        If Me.FormBorderStyle = 0 Then Exit Sub
+        ' With the border already None, a second call does not shift the window again.
+        If Me.FormBorderStyle = Windows.Forms.FormBorderStyle.None Then Exit Sub
 
         If window_sa_top >= 0 Then
             Me.Top = Me.Top + window_sa_top
@@ -415,10 +415,8 @@ Public Class Form3
     Public Sub F_show_titlebar()
         ' Reverse of F_hidden_titlebar. The border is restored first, then the window moves back
         ' by the same amounts.
-        If Me.FormBorderStyle <> 0 Then Exit Sub
-#Disable Warning BC42016 ' 暗黙的な型変換です: 'System.Windows.Forms.FormBorderStyle' から 'Integer' へ。
+        If Me.FormBorderStyle <> Windows.Forms.FormBorderStyle.None Then Exit Sub
         Me.FormBorderStyle = Windows.Forms.FormBorderStyle.Sizable
-#Enable Warning BC42016 ' 暗黙的な型変換です: 'System.Windows.Forms.FormBorderStyle' から 'Integer' へ。
         Me.Refresh()
 
 
@@ -657,7 +655,7 @@ Public Class Form3
 
             ' Tags are built as "image<n>_|-<index>_|-<url>" (see change_image_by_wheel). The
             ' action runs only when pictname is numeric.
-            Dim pictname As String = Instr_pickup(tmp_tag, "image", "_|-", 0, 2147483647)
+            Dim pictname As String = Instr_pickup(tmp_tag, "image", "_|-", 0, Integer.MaxValue)
             If IsNumeric(pictname) Then
                 If index >= 0 Then
                     ' An entry with a movie URL turns "open data" (1) and "open URL" (2) into
@@ -850,7 +848,7 @@ Public Class Form3
         Dim index As Integer = -1
         Dim tmp_tag As String = correct_me_tag()
 
-        Dim pictname As String = Instr_pickup(tmp_tag, "image", "_|-", 0, 2147483647)
+        Dim pictname As String = Instr_pickup(tmp_tag, "image", "_|-", 0, Integer.MaxValue)
         Dim tmp_list() As String = Split(tmp_tag, "_|-")
         If IsNumeric(pictname) And tmp_list.Length >= 3 Then
 
