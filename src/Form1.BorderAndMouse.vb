@@ -274,13 +274,13 @@ Partial Public Class Form1
             ' Unix seconds joined to the zero-padded milliseconds give one millisecond count. For
             ' example, 12 s and 5 ms become "12" & "005" = 12005, so subtracting two readings
             ' gives elapsed milliseconds.
-            Dim custom As Long = Long.Parse(time2unix(jikan).ToString & jikan.Millisecond.ToString("D3"))
+            Dim now_longtime As Long = Long.Parse(time2unix(jikan).ToString & jikan.Millisecond.ToString("D3"))
             ' A gap of more than 200 ms starts a new burst. The counter is set to 1 so the next
             ' decrement reaches 0 and the first notch acts at once.
-            If (custom - wheel_last_longtime) > 200 Then
+            If (now_longtime - wheel_last_longtime) > 200 Then
                 wheel_ignore_counter = 1
             End If
-            wheel_last_longtime = custom
+            wheel_last_longtime = now_longtime
             wheel_ignore_counter -= 1
             If wheel_ignore_counter <= 0 Then
                 ' Within a burst only every wheel_ignore_times-th notch changes the image. A

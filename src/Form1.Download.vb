@@ -11,13 +11,13 @@ Partial Public Class Form1
     ''' image, to the box at index. Only the first two fields are required.
     ''' </summary>
     Private Sub download_image(ByVal o As Object)
-        Dim tn As String
-        Dim oo As String = ""
+        Dim thread_param As String
+        Dim user_agent As String = ""
         Dim tag As String = ""
         Dim movie_url As String = ""
 
-        tn = CType(o, String)
-        Dim arr() As String = Split(tn, "_|_")
+        thread_param = CType(o, String)
+        Dim arr() As String = Split(thread_param, "_|_")
         If arr.Length >= 2 Then
             Dim pb_number As Integer
             pb_number = Val(arr(0))
@@ -26,7 +26,7 @@ Partial Public Class Form1
             _PictureBox_imageURL(pb_number) = arr(1)
             If arr.Length >= 3 Then
                 If arr(2).Length > 0 Then
-                    oo = arr(2).Trim
+                    user_agent = arr(2).Trim
                 End If
             End If
 
@@ -40,14 +40,14 @@ Partial Public Class Form1
             End If
 
             ' Field given as "title<Tab>agent" keeps only the text after the first tab.
-            If oo.IndexOf(vbTab) >= 0 Then
-                oo = Split(oo, vbTab)(1).Trim
+            If user_agent.IndexOf(vbTab) >= 0 Then
+                user_agent = Split(user_agent, vbTab)(1).Trim
             End If
 
             ' A matching site entry replaces the passed agent. An empty agent adds no User-Agent
             ' header at all.
-            oo = useragent_by_sites(arr(1), oo)
-            M_ログ.log1write("UserAgent=" & oo)
+            user_agent = useragent_by_sites(arr(1), user_agent)
+            M_ログ.log1write("UserAgent=" & user_agent)
 
         Dim downloadClient As WebClient = Nothing
         Dim ms As System.IO.MemoryStream = Nothing
@@ -56,8 +56,8 @@ Partial Public Class Form1
             Dim error_code As Integer = 0
             downloadClient = New WebClient()
 
-            If oo.Length > 0 Then
-                downloadClient.Headers.Add("User-Agent", oo)
+            If user_agent.Length > 0 Then
+                downloadClient.Headers.Add("User-Agent", user_agent)
             End If
 
             Dim b As Byte() = Nothing  ' ダウンロードデータ
@@ -71,7 +71,7 @@ Partial Public Class Form1
                 nico_id = Instr_pickup(movie_url & "]", "/watch/", "]", 0, System.Int32.MaxValue)
                 If nico_id.Length > 0 Then
                     Dim info_nico As String
-                    info_nico = get_html_by_webclient("http://ext.nicovideo.jp/api/getthumbinfo/" & nico_id, "UTF-8", oo, 0)
+                    info_nico = get_html_by_webclient("http://ext.nicovideo.jp/api/getthumbinfo/" & nico_id, "UTF-8", user_agent, 0)
 
                     Dim thumb_url As String = Instr_pickup(info_nico, "<thumbnail_url>", "</thumbnail_url>", 0, System.Int32.MaxValue).trim
                     If thumb_url.Length > 0 Then
@@ -420,13 +420,13 @@ exit_b_null:
 
                 Dim Y_tmp As Integer
                 Dim X_tmp As Integer
-                Dim YY_tmp As Integer
-                Dim XX_tmp As Integer
+                Dim offsetLeft As Integer
+                Dim offsetRight As Integer
                 For Y_tmp = pointTop To pointBottom
                     ' Offsets step 3 bytes per pixel from the row start.
-                    YY_tmp = Y_tmp * sourceData.Stride + pointLeft * 3
-                    XX_tmp = Y_tmp * sourceData.Stride + pointRight * 3
-                    For X_tmp = YY_tmp To XX_tmp Step 3
+                    offsetLeft = Y_tmp * sourceData.Stride + pointLeft * 3
+                    offsetRight = Y_tmp * sourceData.Stride + pointRight * 3
+                    For X_tmp = offsetLeft To offsetRight Step 3
 
                         ' Skips bytes past the buffer.
                         If pixels.Length > X_tmp + 2 Then
@@ -446,9 +446,9 @@ exit_b_null:
 
                 'Mosaic化する場所の画素値を平均値にする
                 For Y_tmp = pointTop To pointBottom
-                    YY_tmp = Y_tmp * sourceData.Stride + pointLeft * 3
-                    XX_tmp = Y_tmp * sourceData.Stride + pointRight * 3
-                    For X_tmp = YY_tmp To XX_tmp Step 3
+                    offsetLeft = Y_tmp * sourceData.Stride + pointLeft * 3
+                    offsetRight = Y_tmp * sourceData.Stride + pointRight * 3
+                    For X_tmp = offsetLeft To offsetRight Step 3
                         If pixels.Length > X_tmp + 2 Then
                             ''' エラー Index が配列の境界外です。 2015/04/13
                             pixels(X_tmp) = CType(avgR, Byte)

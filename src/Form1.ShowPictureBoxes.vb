@@ -292,10 +292,10 @@ Partial Public Class Form1
         ' ParameterizedThreadStart passes one object, so the five arguments are joined with "_|_"
         ' in this fixed order: index, url, user agent, tag, movie url. download_image has to split
         ' them in the same order.
-        Dim hantei_temp As String = PictureBox_index.ToString & "_|_" & url
-        hantei_temp = hantei_temp & "_|_" & user_agent & "_|_" & tag_str & "_|_" & movie_url
+        Dim thread_param As String = PictureBox_index.ToString & "_|_" & url
+        thread_param = thread_param & "_|_" & user_agent & "_|_" & tag_str & "_|_" & movie_url
         Dim thread_get_image1 As New Thread(New ParameterizedThreadStart(AddressOf download_image))
-        thread_get_image1.Start(hantei_temp)
+        thread_get_image1.Start(thread_param)
 
     End Sub
 

@@ -783,17 +783,17 @@ Public Class Form3
     'マウススクロールイベント処理
     Private Sub MouseWheelMoved(sender As Object, e As MouseEventArgs)
         If ContainsMouseCursor(PictureBox1) Or ContainsMouseCursor(LabelResTextHighLight) Then
-            Dim tmp1 As Date = Now
+            Dim jikan As Date = Now
             ' Joins Unix seconds with a zero-padded 3-digit millisecond part to make a millisecond
             ' count, e.g. seconds 1000 and 7 ms give "1000" & "007" = 1000007.
-            Dim cyandtime_long As Long = Long.Parse(time2unix(tmp1).ToString & tmp1.Millisecond.ToString("D3"))
+            Dim now_longtime As Long = Long.Parse(time2unix(jikan).ToString & jikan.Millisecond.ToString("D3"))
 
             ' A gap of more than 200 ms starts a new wheel burst, so its first notch acts at once.
             ' Inside a burst only every wheel_ignore_times-th event changes the image.
-            If cyandtime_long - wheel_last_longtime > 200 Then
+            If now_longtime - wheel_last_longtime > 200 Then
                 wheel_ignore_counter = 1
             End If
-            wheel_last_longtime = cyandtime_long
+            wheel_last_longtime = now_longtime
 
             wheel_ignore_counter -= 1
             If wheel_ignore_counter <= 0 Then
@@ -1293,21 +1293,21 @@ Public Class Form3
 
         Try
 
-            Dim flg_tmp() = form3_ResText_font.Split(",")
-            If flg_tmp.Length >= 2 Then
-                If Val(flg_tmp(1)) > 0 Then
+            Dim font_parts() = form3_ResText_font.Split(",")
+            If font_parts.Length >= 2 Then
+                If Val(font_parts(1)) > 0 Then
                     If html.IndexOf("--------------------------------------------------") >= 0 Or html.IndexOf("==================================================") >= 0 Then
                         Dim hasen As String = ""
                         Dim hassen As String = ""
                         Dim i As Integer
 
-                        ' Shortens the 50-char rule lines as the font grows: his = 50 − size + 5,
-                        ' at least 10, giving his − 1 characters. Size 10 gives 44 dashes, and
-                        ' size 60 gives 9.
-                        Dim his As Integer = 50 - Val(flg_tmp(1)) + 5
-                        If his < 10 Then his = 10
+                        ' Shortens the 50-char rule lines as the font grows: rule_length =
+                        ' 50 − size + 5, at least 10, giving rule_length − 1 characters. Size 10
+                        ' gives 44 dashes, and size 60 gives 9.
+                        Dim rule_length As Integer = 50 - Val(font_parts(1)) + 5
+                        If rule_length < 10 Then rule_length = 10
 
-                        For i = 1 To his - 1
+                        For i = 1 To rule_length - 1
                             hasen = hasen & "-"
                             hassen = hassen & "="
                         Next

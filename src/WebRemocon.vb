@@ -195,12 +195,12 @@ Public Class WebRemocon
                     phy_path &= "index.html" 'デフォルト表示ファイルの設定
                 End If
 
-                Dim md1 As String = ""
+                Dim type_note As String = ""
                 If objRes.ContentType IsNot Nothing AndAlso objRes.ContentType.Length > 0 Then
-                    md1 = "(" & objRes.ContentType & ")"
+                    type_note = "(" & objRes.ContentType & ")"
                 End If
 
-                log1write(objReq.Url.LocalPath & "へのリクエストがありました。" & md1)
+                log1write(objReq.Url.LocalPath & "へのリクエストがありました。" & type_note)
 
                 Dim localpath As String = objReq.Url.LocalPath
 
@@ -494,7 +494,7 @@ close_response:
                         Dim movie_x As Integer = 0
                         Dim movie_y As Integer = 0
                         If file_exist(BB_thumbnail_ffprobe_path) = 1 Then
-                            Dim ppo As String = ""
+                            Dim ffprobe_output As String = ""
                             Try
 
 
@@ -514,7 +514,7 @@ close_response:
                                 If psi.Arguments.Length > 3 Then
                                     Try
                                         Using p As Process = Process.Start(psi)
-                                            ppo = p.StandardError.ReadToEnd
+                                            ffprobe_output = p.StandardError.ReadToEnd
                                             p.WaitForExit(10000)
                                         End Using
                                     Catch ex As Exception
@@ -526,10 +526,10 @@ close_response:
                                 log1write("【エラー】" & BB_thumbnail_ffprobe_path & "の実行でエラーが発生しました。" & ex.Message)
                             End Try
 
-                            'ppoの値を利用して縦横を取得する
-                            Dim p2 As Integer = ppo.IndexOf("Stream #")
+                            'ffprobe_outputの値を利用して縦横を取得する
+                            Dim p2 As Integer = ffprobe_output.IndexOf("Stream #")
                             If p2 > 0 Then
-                                Dim tmp As String = Instr_pickup(ppo, "Stream #", vbLf, p2, Integer.MaxValue)
+                                Dim tmp As String = Instr_pickup(ffprobe_output, "Stream #", vbLf, p2, Integer.MaxValue)
                                 While p2 > 0 And tmp.Length > 0
                                     Dim tmp2 As String() = tmp.Split(",")
                                     For i = 0 To tmp2.Length - 1
@@ -542,9 +542,9 @@ close_response:
                                             End If
                                         End If
                                     Next
-                                    p2 = ppo.IndexOf("Stream #", p2 + 1)
+                                    p2 = ffprobe_output.IndexOf("Stream #", p2 + 1)
                                     If p2 > 0 Then
-                                        tmp = Instr_pickup(ppo, "Stream #", vbLf, p2, Integer.MaxValue)
+                                        tmp = Instr_pickup(ffprobe_output, "Stream #", vbLf, p2, Integer.MaxValue)
                                     Else
                                         tmp = ""
                                     End If
