@@ -2,7 +2,7 @@ Imports ImageInClip.M_共通変数
 Imports ImageInClip.M_汎用
 
 ''' <summary>
-''' J5 thumbnail clicks, J6 the thumbnail menu, J7 the viewer. The startup check stays in force:
+''' Thumbnail clicks, the thumbnail menu and the viewer. The startup check stays in force:
 ''' each test sets puStrs itself, as the check would, and then drives the program's own handlers.
 ''' </summary>
 <Collection("UI")>
@@ -34,7 +34,7 @@ Public Class ClickTests
     End Function
 
     <Fact>
-    Public Sub J5_click_codes_open_close_resize_delete_and_play()
+    Public Sub click_codes_open_close_resize_delete_and_play()
         UI.Run(Sub()
                    Dim urls As String() = Three_pictures(701, "idC")
                    App.MouceClickedSelect(Box(urls(0)).Name, 2)
@@ -100,7 +100,7 @@ Public Class ClickTests
     End Sub
 
     <Fact>
-    Public Sub J6_thumbnail_menu_saves_copies_hides_and_reloads()
+    Public Sub thumbnail_menu_saves_copies_hides_and_reloads()
         UI.Run(Sub()
                    Dim urls As String() = Three_pictures(711, "idMenu")
                    Dim menu_on As Action(Of String) = Sub(url)
@@ -179,7 +179,7 @@ Public Class ClickTests
     End Sub
 
     <Fact>
-    Public Sub J7_viewer_wheel_text_overlay_idle_close_border_and_position()
+    Public Sub viewer_wheel_text_overlay_idle_close_border_and_position()
         UI.Run(Sub()
                    Dim urls As String() = Three_pictures(721, "idV")
                    IO.File.Delete(IO.Path.Combine(Bin, "window3_status.txt"))

@@ -2,7 +2,7 @@ Imports ImageInClip.M_共通変数
 Imports ImageInClip.M_汎用
 
 ''' <summary>
-''' J2 posts to thumbnails, J13 timed rules, J15 mosaic: posts go through Timer1 of the program's
+''' Posts to thumbnails, timed rules and the mosaic: posts go through Timer1 of the program's
 ''' own Form1, pictures come from its own html folder.
 ''' </summary>
 <Collection("UI")>
@@ -13,24 +13,24 @@ Public Class PostTests
     End Function
 
     <Fact>
-    Public Sub J2_a_post_with_a_picture_link_becomes_a_shown_entry()
+    Public Sub a_post_with_a_picture_link_becomes_a_shown_entry()
         UI.Run(Sub()
                    Dim green As Color = Color.FromArgb(10, 200, 30)
-                   Save_picture("j2.png", green)
+                   Save_picture("post101.png", green)
                    label_show_ResNumber = 1
-                   Dim url As String = Picture_url("j2.png")
-                   Dim post As String = Post_text(101, "idJ2", "見て " & url, "J2スレ", "j2board", "1700000101")
+                   Dim url As String = Picture_url("post101.png")
+                   Dim post As String = Post_text(101, "id101", "見て " & url, "テストスレ", "testboard", "1700000101")
                    Assert.Equal("OK", Http_get("http://127.0.0.1:40034/WI_ImageURL.html?temp=" & Web.HttpUtility.UrlEncode(post)).Trim)
                    Assert.True(WaitFor(Function() image_list IsNot Nothing AndAlso Entry_index(url) >= 0))
                    Dim i As Integer = Entry_index(url)
                    Dim entry As clipboardstructure = image_list(i)
                    Assert.Equal(101, entry.ResNumber)
-                   Assert.Equal("idJ2", entry.userID)
+                   Assert.Equal("id101", entry.userID)
                    Assert.Equal("1700000101", entry.ThreadNumber_str)
-                   Assert.Equal("J2スレ", entry.thread_title)
+                   Assert.Equal("テストスレ", entry.thread_title)
                    Assert.Equal("", entry.movie_url)
-                   Assert.Equal("■ J2スレ." & vbCrLf & "【101】　　　idJ2" & vbCrLf & "見て " & url, entry.ResText)
-                   Assert.Contains("WI_search_anchor.html?temp=1700000101,101,0,1,1,j2board", Global.ImageInClip.M_ログ.log1)
+                   Assert.Equal("■ テストスレ." & vbCrLf & "【101】　　　id101" & vbCrLf & "見て " & url, entry.ResText)
+                   Assert.Contains("WI_search_anchor.html?temp=1700000101,101,0,1,1,testboard", Global.ImageInClip.M_ログ.log1)
                    Assert.True(Shows(url, green))
                    Assert.True(WaitFor(Function() Label_of(i).Text = "【101】" AndAlso Label_of(i).Visible))
                    label_show_ResNumber = 2
@@ -121,7 +121,7 @@ Public Class PostTests
     End Sub
 
     <Fact>
-    Public Sub J13_old_entries_are_hidden_aged_urls_purged_on_a_board_change_and_old_NG_users_cleared()
+    Public Sub old_entries_are_hidden_aged_urls_purged_on_a_board_change_and_old_NG_users_cleared()
         UI.Run(Sub()
                    Dim now_unix As Integer = Global.ImageInClip.M_ライブラリ.time2unix(Now)
                    Dim old_url As String = Picture_url("aged.png")
@@ -153,7 +153,7 @@ Public Class PostTests
     End Sub
 
     <Fact>
-    Public Sub J15_matching_pictures_are_mosaicked_until_white_listed()
+    Public Sub matching_pictures_are_mosaicked_until_white_listed()
         UI.Run(Sub()
                    Using b As New Bitmap(320, 180)
                        For x As Integer = 0 To 319

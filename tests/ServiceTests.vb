@@ -2,7 +2,7 @@ Imports ImageInClip.M_共通変数
 Imports ImageInClip.M_汎用
 
 ''' <summary>
-''' J3 the program's HTTP server, J4 anchors from the 40033 stand-in, J14 the user agent, J16 movies.
+''' The program's HTTP server, anchors from the 40033 stand-in, the user agent and movies.
 ''' </summary>
 <Collection("UI")>
 Public Class ServiceTests
@@ -30,7 +30,7 @@ Public Class ServiceTests
     End Function
 
     <Fact>
-    Public Sub J3_files_have_their_MIME_type_and_a_missing_one_the_error_page()
+    Public Sub files_have_their_MIME_type_and_a_missing_one_the_error_page()
         UI.Run(Sub()
                    Dim ct As String = Nothing
                    IO.File.WriteAllText(IO.Path.Combine(Html, "style.css"), "body{}")
@@ -49,7 +49,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub J3_placeholders_come_from_html_or_the_resources()
+    Public Sub placeholders_come_from_html_or_the_resources()
         UI.Run(Sub()
                    Near(Color.FromArgb(32, 32, 32), Pixel(Fetch("iconjpg_nico_id1.jpg")))
                    Near(Color.FromArgb(0, 96, 192), Pixel(Fetch("tweet_video.jpg")))
@@ -69,7 +69,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub J3_mp4_thumbnails_are_made_by_ffmpeg_sized_by_ffprobe_or_fall_back()
+    Public Sub mp4_thumbnails_are_made_by_ffmpeg_sized_by_ffprobe_or_fall_back()
         UI.Run(Sub()
                    Dim ffmpeg As Process = Process.Start("ffmpeg", "-loglevel error -y -f lavfi -i testsrc=size=320x240:rate=10 -t 2 -pix_fmt yuv420p " & IO.Path.Combine(Html, "clip.mp4"))
                    ffmpeg.WaitForExit()
@@ -86,7 +86,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub J4_anchors_come_from_the_40033_service()
+    Public Sub anchors_come_from_the_40033_service()
         UI.Run(Sub()
                    Dim dir As String = IO.Path.Combine(Bin, "anchor_threads")
                    IO.Directory.CreateDirectory(dir)
@@ -146,7 +146,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub J14_the_Firefox_agent_is_taken_every_24_hours()
+    Public Sub the_Firefox_agent_is_taken_every_24_hours()
         UI.Run(Sub()
                    Dim agent_before As String = UserAgent_default
                    Dim firefox As String = "Mozilla/5.0 (X11; Linux x86_64; rv:128.0) Gecko/20100101 Firefox/128.0"
@@ -172,7 +172,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub J16_movies_go_to_their_browser_the_movie_window_or_the_system()
+    Public Sub movies_go_to_their_browser_the_movie_window_or_the_system()
         UI.Run(Sub()
                    Dim recorded As String = Movie_recorder("movie_browser", "movies.example|clips.example")
                    play_movie("https://clips.example/v/1", "tag")

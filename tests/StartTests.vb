@@ -2,7 +2,7 @@
 Public Class StartTests
 
     <Fact>
-    Public Sub J1_main_window_serves_files_from_its_html_folder()
+    Public Sub main_window_serves_files_from_its_html_folder()
         UI.Run(Sub()
                    Assert.True(App.Visible)
                    Assert.Equal(1, Global.ImageInClip.M_共通変数.start_ok)

@@ -2,8 +2,8 @@ Imports ImageInClip.M_共通変数
 Imports ImageInClip.M_汎用
 
 ''' <summary>
-''' J8 menus, J9 the log window, J10 the settings window, J11 settings kept over a restart, J12 the
-''' TvtComment link, J17 the main window's mouse.
+''' Menus, the log window, the settings window, settings kept over a restart, the TvtComment link
+''' and the main window's mouse.
 ''' </summary>
 <Collection("UI")>
 Public Class WindowTests
@@ -27,7 +27,7 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub J10_the_settings_window_saves_and_applies_the_settings()
+    Public Sub the_settings_window_saves_and_applies_the_settings()
         UI.Run(Sub()
                    Send(Post_text(801, "idSet", Picture_url("set1.png")))
                    Dim i As Integer = Entry_index(Picture_url("set1.png"))
@@ -52,7 +52,7 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub J11_settings_and_position_are_kept_over_a_restart_and_the_ini_is_read()
+    Public Sub settings_and_position_are_kept_over_a_restart_and_the_ini_is_read()
         UI.Run(Sub()
                    IO.File.Delete(IO.Path.Combine(Bin, "ImageInClip.ini"))
                    App.read_ini()
@@ -104,15 +104,15 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub J9_the_log_window_follows_the_log_copies_it_and_keeps_its_place()
+    Public Sub the_log_window_follows_the_log_copies_it_and_keeps_its_place()
         UI.Run(Sub()
                    App.ログToolStripMenuItem.PerformClick()
                    Dim log_window As ImageInClip.Form2 = Global.ImageInClip.My.MyProject.Forms.Form2
                    Assert.True(WaitFor(Function() log_window.Visible))
-                   Global.ImageInClip.M_ログ.log1write("J9の行")
-                   Assert.True(WaitFor(Function() log_window.TextBoxLog.Text.Contains("J9の行")))
+                   Global.ImageInClip.M_ログ.log1write("ログの行")
+                   Assert.True(WaitFor(Function() log_window.TextBoxLog.Text.Contains("ログの行")))
                    log_window.ButtonCopy2Clip.PerformClick()
-                   Assert.Contains("J9の行", Clipboard.GetText())
+                   Assert.Contains("ログの行", Clipboard.GetText())
                    log_window.Bounds = New Rectangle(100, 500, 400, 200)
                    Pump(300)
                    Dim saved As Rectangle = log_window.Bounds
@@ -126,7 +126,7 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub J8_tray_and_window_menus()
+    Public Sub tray_and_window_menus()
         UI.Run(Sub()
                    Tray_click(App.ShowTitleBar)
                    Assert.Equal(0, show_titlebar)
@@ -177,7 +177,7 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub J12_the_window_hides_without_TvtComment_and_comes_back_with_it()
+    Public Sub the_window_hides_without_TvtComment_and_comes_back_with_it()
         UI.Run(Sub()
                    puStrs = {"_|-"}
                    Send(Post_text(821, "idHide", Picture_url("hide.png")))
@@ -199,7 +199,7 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub J17_wheel_drag_and_resize_on_the_main_window()
+    Public Sub wheel_drag_and_resize_on_the_main_window()
         UI.Run(Sub()
                    puStrs = {"_|-"}
                    Pump(1100)
