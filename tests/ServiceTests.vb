@@ -114,6 +114,10 @@ Public Class ServiceTests
                        Send(Post_text(9, "eee", Picture_url("anc4.png"), thread:="1744444444"))
                        Assert.Equal("■ テストスレ." & vbCrLf & "【9】　　　eee" & vbCrLf & Picture_url("anc4.png"), image_list(Entry_index(Picture_url("anc4.png"))).ResText)
 
+                       ' The program's own refresh runs on a worker at seconds 6, 21, 36 and 51; the one below
+                       ' starts while no such worker runs, so neither undoes what the other marks.
+                       Dim doing As Reflection.FieldInfo = CType(Private_member("refresh_anchor_doing"), Reflection.FieldInfo)
+                       Assert.True(WaitFor(Function() Now.Second Mod 15 < 5 AndAlso CInt(doing.GetValue(App)) = 0, 16000))
                        IO.File.AppendAllText(thread1, "名無し<>sage<>2026/12/15 ID:ddd<> &gt;&gt;1 追加 <>" & vbLf)
                        CType(Private_member("refresh_anchor"), Reflection.MethodInfo).Invoke(App, Nothing)
                        i = Entry_index(Picture_url("anc1.png"))

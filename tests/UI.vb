@@ -3,12 +3,14 @@ Imports System.Runtime.ExceptionServices
 
 ''' <summary>
 ''' The program's forms live on one UI thread, shared by every test. Run hands a test body to that
-''' thread and waits for it; between bodies, and in Pump, messages are pumped with DoEvents.
+''' thread and waits for it; between bodies, and in Pump, messages are pumped with DoEvents. When the
+''' test domain unloads, the program is ended on that thread and the thread leaves its loop.
 ''' </summary>
 Public Module UI
 
     Private ReadOnly work As New BlockingCollection(Of Action)
     Private ui_thread As Threading.Thread
+    Private ended As Boolean
     Public ReadOnly Bin As String = IO.Path.GetDirectoryName(GetType(Global.ImageInClip.Form1).Assembly.Location)
     Public ReadOnly Html As String = IO.Path.Combine(Bin, "html")
 
@@ -20,6 +22,7 @@ Public Module UI
                 ui_thread.SetApartmentState(Threading.ApartmentState.STA)
                 ui_thread.Start()
                 work.Add(AddressOf Start_program)
+                AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Run(AddressOf End_program)
             End If
         End SyncLock
         Dim done As New Threading.ManualResetEventSlim
@@ -42,7 +45,7 @@ Public Module UI
     End Sub
 
     Private Sub Loop_messages()
-        While True
+        While Not ended
             Dim a As Action = Nothing
             If work.TryTake(a, 10) Then
                 a()
@@ -67,6 +70,11 @@ Public Module UI
         Start_tvtcomment()
         Global.ImageInClip.My.MyProject.Forms.Form1.Show()
         Pump(500)
+    End Sub
+
+    Private Sub End_program()
+        ended = True
+        Application.Exit()
     End Sub
 
     Public ReadOnly Property App As Global.ImageInClip.Form1
